@@ -1,0 +1,627 @@
+Public Class Menu
+    Dim strParentStyleSelected As String
+    Public Width As Integer
+    Public SubHeight As Integer
+    Public Speed_TimeInterval As Integer
+    Public Speed_Step As Integer
+    Public CanClose As Boolean
+    Public SelectedIndex As Integer
+    Public AutoIndex As Boolean
+    Public URLTarget As String
+    Public Style_ParentOver As String
+    Public Style_Parent As String
+    Public Style_ParentSelected As String
+    Public Style_Border As String
+    Public Style_ChildrenBox As String
+    Public Style_ChildOver As String
+    Public Style_Child As String
+    Public Style_ChildSelected As String
+    Public Image_Parent As String
+    Public Image_ParentOver As String
+    Public Image_ParentSelected As String
+    Public Image_Child As String
+    Public Image_ChildOver As String
+    Public Image_ChildSelected As String
+    Dim strInitialStyle As String
+    Private p_DataArray As String(,)
+    Dim p_LastElement As Long
+    Dim p_CountArray As Long
+    Dim p_FullArray() As String
+    Dim numOps As Long
+    Dim p_LastIndex As String
+
+    ''' <summary>
+    ''' Every class name ends in numOps to match the names the markup and script use. Style values
+    ''' are inserted verbatim, each followed by ";", and the defaults are declaration lists without
+    ''' a trailing semicolon. Width is written as a bare number with no unit.
+    ''' </summary>
+    Private Function GetHead() As String
+        Dim arr(15) As String
+        arr(0) = Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "<!-- obout ASP Slide Menu Component   http://www.vendor.example -->" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10)
+        arr(1) = "<style type=text/css>" & Chr(13) & Chr(10) & "<!--" & Chr(13) & Chr(10)
+        arr(2) = ".SM_po" & numOps & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentOver & ";}" & Chr(13) & Chr(10)
+        arr(3) = ".SM_p" & numOps & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_Parent & ";}" & Chr(13) & Chr(10)
+        arr(4) = ".SM_co" & numOps & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildOver & ";}" & Chr(13) & Chr(10)
+        arr(5) = ".SM_c" & numOps & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_Child & ";}" & Chr(13) & Chr(10)
+        arr(6) = ".SM_cb" & numOps & " {" & Style_ChildrenBox & ";}" & Chr(13) & Chr(10)
+        arr(7) = ".SM_ps" & numOps & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentSelected & ";}" & Chr(13) & Chr(10)
+        arr(8) = ".SM_cs" & numOps & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildSelected & ";}" & Chr(13) & Chr(10)
+        arr(9) = ".SMEmptyDiv" & numOps & " {overflow:hidden; width:100%; border-top:" & Style_Border & ";} " & Chr(13) & Chr(10) & "-->" & "</style>"
+        GetHead = Join(arr, "")
+    End Function
+
+    ''' <summary>
+    ''' Items render in the order added, and element 0 is always rendered as a parent whatever its
+    ''' kind. Each parent opens a table row, and the children after it go inside its Sub box until
+    ''' the next parent. SelectedIndex is the 1-based position among all items, parents and children
+    ''' alike; the default of -2 matches none.
+    ''' </summary>
+    Public Function HTML() As String
+        Dim i, m, tString1, tString2 As Long
+        Dim lngArrayCount As Long
+        Dim tInit As Long
+        Dim strRange As Boolean
+        strRange = True
+        lngArrayCount = 18
+        tString2 = 1
+        Dim lastSelectedParentIndex As Long = 0
+        tInit = 1
+        Dim t_ParentOver As Long
+        t_ParentOver = 0
+        Dim SubPart As Long
+        Dim objParentImg As Long
+        Dim SubPartOps As Long
+        tString1 = 1
+        ' Slots are addressed by fixed or running indexes, and many stay unset. Join writes unset
+        ' slots as empty text, so the gaps add nothing to the output. The size comes from the
+        ' capacity p_CountArray, not the item count: the default of 10 gives slots 0 to 160.
+        ReDim p_FullArray(p_CountArray * 13 + 30)
+
+        p_FullArray(0) = GetHead()
+        p_FullArray(2) = "<table border=0 cellspacing=0 cellpadding=0 style=""border-left:" & Style_Border & "; border-right:" & Style_Border & "; border-bottom:" & Style_Border & ";""><tr><td>"
+
+        ' With no items, row 0 is still read. Its unset cells compare equal to "" in VB, so one
+        ' empty parent is rendered.
+        If p_DataArray(2, 0) <> "" Then
+            ' The closing quote of href is left to the next slot so that "?sm=" or "&sm=" can be
+            ' appended inside it.
+            p_FullArray(3) = "<a href=""" & p_DataArray(2, 0) & ""
+            If AutoIndex = strRange Then
+                ' "page.aspx" becomes "page.aspx?sm=1", while "page.aspx?a=1" becomes
+                ' "page.aspx?a=1&sm=1".
+                If InStr(1, p_DataArray(2, 0), "?") = 0 Then
+                    p_FullArray(4) = "?sm=1"""
+                Else
+                    p_FullArray(4) = "&sm=1"""
+                End If
+            Else
+                p_FullArray(4) = """"
+            End If
+
+            If URLTarget <> "" Then
+                p_FullArray(5) = " target=""" & URLTarget & """>"
+            Else
+                p_FullArray(5) = ">"
+            End If
+        End If
+        p_FullArray(6) = "<div id=""SM" & numOps & "1"""
+
+        If tString2 = SelectedIndex Then
+            p_FullArray(7) = " class=""SM_ps" & numOps & """ "
+        Else
+            p_FullArray(7) = " class=""SM_p" & numOps & """ "
+            t_ParentOver = 7
+        End If
+        ' Row 3 holds the third argument of AddParent. When it is set, it is passed to SMpoc2 and
+        ' used as this box's open height instead of SubHeight.
+        If p_DataArray(3, 0) = "" Then
+            p_FullArray(8) = "onclick='SMpoc" & numOps & "(""SM" & numOps & "1Sub"")' "
+        Else
+            p_FullArray(8) = "onclick='SMpoc2" & numOps & "(""SM" & numOps & "1Sub"", " & p_DataArray(3, 0) & ")' "
+        End If
+
+        If tString2 <> SelectedIndex Then
+            SubPart = 9
+            ' No hover handlers are written when the hover look equals the normal look. Selected
+            ' parents never get them, so they keep the selected style.
+            If Style_Parent = Style_ParentOver And Image_Parent = Image_ParentOver Then
+                p_FullArray(9) = ">"
+            Else
+                p_FullArray(9) = "onmouseover='SMcs" & numOps & "(this, ""SM_po" & numOps & """, """ & Image_ParentOver & """)' "
+                p_FullArray(10) = "onmouseout='SMcs" & numOps & "(this, ""SM_p" & numOps & """, """ & Image_Parent & """)'>"
+            End If
+        Else
+            p_FullArray(9) = ">"
+        End If
+
+        objParentImg = 14
+
+        If tString2 = SelectedIndex Then
+            If Image_ParentSelected <> "" Then
+                p_FullArray(14) = "<img id=""SM" & numOps & "1I"" src=""" & Image_ParentSelected & """ border=""0"">"
+            End If
+        Else
+            If Image_Parent <> "" Then
+                p_FullArray(14) = "<img id=""SM" & numOps & "1I"" src=""" & Image_Parent & """ border=""0"">"
+            End If
+        End If
+        p_FullArray(15) = p_DataArray(1, 0) & "</div>"
+
+        If p_DataArray(2, 0) <> "" Then
+            p_FullArray(16) = "</a>"
+        End If
+        p_FullArray(17) = "<div id=""SM" & numOps & "1Sub"""
+        p_FullArray(18) = " style=""width:" & Width & "; height:0; display:none; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+
+        ' A selected parent renders its box open only when it has no link. strParentStyleSelected
+        ' tells the script which box starts open.
+        If tString2 = SelectedIndex And p_DataArray(2, 0) = "" Then
+            If p_DataArray(3, 0) = "" Then
+                p_FullArray(18) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+            Else
+                p_FullArray(18) = " style=""width:" & Width & "; height:" & p_DataArray(3, 0) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+            End If
+
+            strParentStyleSelected = "SM" & numOps & "1Sub"
+        End If
+
+        SubPartOps = 19
+
+        For i = 1 To p_LastElement - 1
+            If p_DataArray(0, i) = "1" Then
+                tString2 = tString2 + 1
+                tInit = tInit + 1
+                lastSelectedParentIndex = i
+                ' The two closing divs end the previous parent's SMEmptyDiv and its Sub box, then
+                ' a new table row begins.
+                p_FullArray(SubPartOps) = "<div class=""SMEmptyDiv" & numOps & """></div></div></td></tr><tr><td>"
+
+                SubPartOps = SubPartOps + 1
+                If p_DataArray(2, i) <> "" Then
+                    p_FullArray(SubPartOps) = "<a href=""" & p_DataArray(2, i) & ""
+
+                    SubPartOps = SubPartOps + 1
+
+                    If AutoIndex = strRange Then
+                        If InStr(1, p_DataArray(2, i), "?") = 0 Then
+                            ' Parents carry their 1-based position; inside the loop tString2
+                            ' always equals i + 1.
+                            p_FullArray(SubPartOps) = "?sm=" & i + 1 & """"
+                        Else
+                            p_FullArray(SubPartOps) = "&sm=" & i + 1 & """"
+                        End If
+                    Else
+                        p_FullArray(SubPartOps) = """"
+                    End If
+
+                    SubPartOps = SubPartOps + 1
+
+                    If URLTarget <> "" Then
+                        p_FullArray(SubPartOps) = " target=""" & URLTarget & """>"
+                    Else
+                        p_FullArray(SubPartOps) = ">"
+                    End If
+                End If
+                SubPartOps = SubPartOps + 1
+                tString1 = SubPartOps
+                ' Later parents use their slot index as the id number, so ids are unique within
+                ' one render; the first parent uses 1.
+                p_FullArray(SubPartOps) = "<div id=""SM" & numOps & "" & SubPartOps & """"
+
+                SubPartOps = SubPartOps + 1
+
+                If i + 1 = SelectedIndex Then
+                    t_ParentOver = SubPartOps
+                    p_FullArray(SubPartOps) = " class=""SM_ps" & numOps & """ "
+                Else
+                    t_ParentOver = SubPartOps
+                    p_FullArray(SubPartOps) = " class=""SM_p" & numOps & """ "
+                End If
+                SubPartOps = SubPartOps + 1
+                If p_DataArray(3, i) = "" Then
+                    p_FullArray(SubPartOps) = "onclick='SMpoc" & numOps & "(""SM" & numOps & "" & tString1 & "Sub"")' "
+                Else
+                    p_FullArray(SubPartOps) = "onclick='SMpoc2" & numOps & "(""SM" & numOps & "" & tString1 & "Sub"", " & p_DataArray(3, i) & ")' "
+                End If
+
+                SubPartOps = SubPartOps + 1
+
+                If tString2 <> SelectedIndex Then
+                    SubPart = SubPartOps
+
+                    If Style_Parent = Style_ParentOver And Image_Parent = Image_ParentOver Then
+                        p_FullArray(SubPartOps) = ">"
+                    Else
+                        p_FullArray(SubPartOps) = "onmouseover='SMcs" & numOps & "(this, ""SM_po" & numOps & """, """ & Image_ParentOver & """)' "
+                        SubPartOps = SubPartOps + 1
+                        p_FullArray(SubPartOps) = "onmouseout='SMcs" & numOps & "(this, ""SM_p" & numOps & """, """ & Image_Parent & """)'>"
+                    End If
+                Else
+                    p_FullArray(SubPartOps) = ">"
+                End If
+                SubPartOps = SubPartOps + 1
+
+                objParentImg = SubPartOps
+
+                If tString2 = SelectedIndex Then
+                    If Image_ParentSelected <> "" Then
+                        p_FullArray(SubPartOps) = "<img id=""SM" & numOps & "" & tString1 & "I"" src=""" & Image_ParentSelected & """ border=""0"">"
+                    End If
+                Else
+                    If Image_Parent <> "" Then
+                        p_FullArray(SubPartOps) = "<img id=""SM" & numOps & "" & tString1 & "I"" src=""" & Image_Parent & """ border=""0"">"
+                    End If
+                End If
+                SubPartOps = SubPartOps + 1
+                p_FullArray(SubPartOps) = p_DataArray(1, i)
+                SubPartOps = SubPartOps + 1
+                p_FullArray(SubPartOps) = "</div>"
+
+                If p_DataArray(2, i) <> "" Then
+                    SubPartOps = SubPartOps + 1
+                    p_FullArray(SubPartOps) = "</a>"
+                End If
+
+                SubPartOps = SubPartOps + 1
+                p_FullArray(SubPartOps) = "<div id=""SM" & numOps & "" & tString1 & "Sub"""
+                SubPartOps = SubPartOps + 1
+
+                ' This is the slot of the parent's box style, kept so a selected child can rewrite
+                ' it to render open.
+                lngArrayCount = SubPartOps
+
+                p_FullArray(SubPartOps) = " style=""width:" & Width & "; height:0; display:none; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+
+                If tString2 = SelectedIndex Then
+                    If p_DataArray(3, i) = "" Then
+                        p_FullArray(lngArrayCount) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                    Else
+                        p_FullArray(lngArrayCount) = " style=""width:" & Width & "; height:" & p_DataArray(3, i) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                    End If
+
+                    strParentStyleSelected = "SM" & numOps & "" & tString1 & "Sub"
+                End If
+            Else
+                m = SubPartOps
+                tString2 = tString2 + 1
+
+                If p_DataArray(2, i) <> "" Then
+                    ' tInit counts parents and linked children so far, so the number a child link
+                    ' carries does not count unlinked children.
+                    tInit = tInit + 1
+                    p_FullArray(SubPartOps) = "<a href=""" & p_DataArray(2, i) & ""
+
+                    SubPartOps = SubPartOps + 1
+                    If AutoIndex = strRange Then
+                        If InStr(1, p_DataArray(2, i), "?") = 0 Then
+                            p_FullArray(SubPartOps) = "?sm=" & tInit & """"
+                        Else
+                            p_FullArray(SubPartOps) = "&sm=" & tInit & """"
+                        End If
+                    Else
+                        p_FullArray(SubPartOps) = """"
+                    End If
+
+                    SubPartOps = SubPartOps + 1
+                    If URLTarget <> "" Then
+                        p_FullArray(SubPartOps) = " target=""" & URLTarget & """>"
+                    Else
+                        p_FullArray(SubPartOps) = ">"
+                    End If
+                End If
+
+                SubPartOps = SubPartOps + 1
+                ' Child ids contain the slot index m twice. The img id below adds "I" so that SMcs
+                ' can find it.
+                p_FullArray(SubPartOps) = "<div id=""SM" & numOps & "" & m & "Sub" & m & """"
+                SubPartOps = SubPartOps + 1
+
+                ' A selected child reaches back into its parent's slots recorded earlier
+                ' (t_ParentOver, SubPart, objParentImg, lngArrayCount). It uses them to restyle
+                ' that parent as selected, drop its hover handlers and render its box open. This
+                ' happens only when that parent has no link.
+                If tString2 = SelectedIndex And p_DataArray(2, lastSelectedParentIndex) = "" Then
+                    p_FullArray(SubPartOps) = " class=""SM_cs" & numOps & """"
+                    p_FullArray(t_ParentOver) = " class=""SM_ps" & numOps & """ "
+                    p_FullArray(SubPart) = ">"
+                    p_FullArray(SubPart + 1) = ""
+                    If Image_ParentSelected <> "" Then
+                        p_FullArray(objParentImg) = "<img src=""" & Image_ParentSelected & """>"
+                    End If
+
+                    If p_DataArray(3, lastSelectedParentIndex) = "" Then
+                        p_FullArray(lngArrayCount) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                    Else
+                        p_FullArray(lngArrayCount) = " style=""width:" & Width & "; height:" & p_DataArray(3, lastSelectedParentIndex) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                    End If
+                    strParentStyleSelected = "SM" & numOps & "" & tString1 & "Sub"
+                Else
+                    p_FullArray(SubPartOps) = " class=""SM_c" & numOps & """"
+                End If
+                SubPartOps = SubPartOps + 1
+                If tString2 <> SelectedIndex Then
+                    If Style_Child = Style_ChildOver And Image_Child = Image_ChildOver Then
+                        p_FullArray(SubPartOps) = ">"
+                    ElseIf CBool(p_DataArray(4, i)) = strRange Then
+                        p_FullArray(SubPartOps) = " onmouseover='SMcs" & numOps & "(this, ""SM_co" & numOps & """, """ & Image_ChildOver & """)' "
+                        SubPartOps = SubPartOps + 1
+                        p_FullArray(SubPartOps) = "onmouseout='SMcs" & numOps & "(this, ""SM_c" & numOps & """, """ & Image_Child & """)'>"
+                    Else
+                        p_FullArray(SubPartOps) = " onmouseover='SMcs" & numOps & "(this, ""SM_co" & numOps & """, """")' "
+                        SubPartOps = SubPartOps + 1
+                        p_FullArray(SubPartOps) = "onmouseout='SMcs" & numOps & "(this, ""SM_c" & numOps & """, """")'>"
+                    End If
+                Else
+                    p_FullArray(SubPartOps) = ">"
+                End If
+                SubPartOps = SubPartOps + 1
+
+                If CBool(p_DataArray(4, i)) = strRange Then
+                    If tString2 = SelectedIndex Then
+                        If Image_ChildSelected <> "" Then
+                            p_FullArray(SubPartOps) = "<img id=""SM" & numOps & "" & m & "Sub" & m & "I"" src=""" & Image_ChildSelected & """ border=""0"">"
+                        End If
+                    Else
+
+                        If Image_Child <> "" Then
+                            p_FullArray(SubPartOps) = "<img id=""SM" & numOps & "" & m & "Sub" & m & "I"" src=""" & Image_Child & """ border=""0"">"
+                        End If
+                    End If
+                End If
+
+                SubPartOps = SubPartOps + 1
+                p_FullArray(SubPartOps) = p_DataArray(1, i)
+                SubPartOps = SubPartOps + 1
+                p_FullArray(SubPartOps) = "</div>"
+                If p_DataArray(2, i) <> "" Then
+                    SubPartOps = SubPartOps + 1
+                    p_FullArray(SubPartOps) = "</a>"
+                End If
+            End If
+            SubPartOps = SubPartOps + 1
+        Next i
+        p_FullArray(SubPartOps) = "<div class=""SMEmptyDiv" & numOps & """></div></div></td></tr>"
+        SubPartOps = SubPartOps + 1
+        If p_LastIndex = "show" Then
+            p_FullArray(SubPartOps) = "<tr><td><a href=""http://www.vendor.example""><div style=""border-top:" & Style_Border & "; width:" & Width & "; text-decoration:none; color:6080a0; font:bold 10px verdana; cursor:hand;""><center>FREE version is limited to 5 lines and 4 sublines. Click for more info.</center></div></a></td></tr></table>"
+            SubPartOps = SubPartOps + 1
+
+        Else
+            p_FullArray(SubPartOps) = "</table>"
+        End If
+        ' The script is built after the loop because it embeds strParentStyleSelected, which the
+        ' loop sets. It goes into slot 1, so it still lands between the style sheet in slot 0 and
+        ' the table in slot 2.
+        p_FullArray(1) = Me.GetScript()
+        SubPartOps = SubPartOps + 1
+
+        p_FullArray(SubPartOps) = Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "<!-- obout ASP Slide Menu Component   http://www.vendor.example -->" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10)
+        HTML = Join(p_FullArray, "")
+    End Function
+
+    ''' <summary>
+    ''' Only &lt; and &gt; are replaced in the label; the link and third argument are stored as
+    ''' given. A DBNull link is stored as empty, so the parent renders without an anchor.
+    ''' </summary>
+    Public Sub AddParent(ByVal Label_Par As Object, Optional ByVal Link As Object = "", Optional ByVal TargetFrame As Object = "")
+        Label_Par = Replace(CStr(Label_Par), "<", "&lt;")
+        Label_Par = Replace(CStr(Label_Par), ">", "&gt;")
+        ' When full, the array grows by 10 columns. ReDim Preserve can only resize the last
+        ' dimension, which is why items are the second index and fields the first.
+        If p_LastElement = p_CountArray Then
+            ReDim Preserve p_DataArray(5, p_CountArray + 10)
+            p_CountArray = p_CountArray + 10
+        End If
+        ' Rows hold: 0 the kind ("1" parent, "2" child), 1 the label, 2 the link, 3 a parent's
+        ' open height or "", and 4 "" for parents or "True" for children.
+        p_DataArray(0, p_LastElement) = CStr(1)
+        p_DataArray(1, p_LastElement) = CStr(Label_Par)
+        If IsDBNull(Link) Then
+            p_DataArray(2, p_LastElement) = ""
+        Else
+            p_DataArray(2, p_LastElement) = CStr(Link)
+        End If
+        p_DataArray(3, p_LastElement) = CStr(TargetFrame)
+        p_DataArray(4, p_LastElement) = ""
+        p_LastElement = p_LastElement + 1
+    End Sub
+
+    Public Sub AddChild(ByVal Label_Par As Object, ByVal Link As Object)
+        Label_Par = Replace(CStr(Label_Par), "<", "&lt;")
+        Label_Par = Replace(CStr(Label_Par), ">", "&gt;")
+        If p_LastElement = p_CountArray Then
+            ReDim Preserve p_DataArray(5, p_CountArray + 10)
+            p_CountArray = p_CountArray + 10
+        End If
+        p_DataArray(0, p_LastElement) = CStr(2)
+        p_DataArray(1, p_LastElement) = CStr(Label_Par)
+        If IsDBNull(Link) Then
+            p_DataArray(2, p_LastElement) = ""
+        Else
+            p_DataArray(2, p_LastElement) = CStr(Link)
+        End If
+        p_DataArray(3, p_LastElement) = ""
+        p_DataArray(4, p_LastElement) = CStr(True)
+        p_LastElement = p_LastElement + 1
+    End Sub
+
+    Public Sub New()
+        ReDim Me.p_DataArray(3, 10)
+        p_LastIndex = ""
+        strParentStyleSelected = ""
+        SubHeight = 100
+        ' These are the timer interval in milliseconds and the pixels moved per tick. With
+        ' SubHeight 100 and a step of 5, a box opens in 20 ticks.
+        Speed_TimeInterval = 1
+        Speed_Step = 5
+        Width = 100
+        CanClose = False
+        ' This ReDim replaces the one above and gives rows 0 to 5 and columns 0 to 10.
+        ReDim p_DataArray(5, 10)
+        p_LastElement = 0
+        p_CountArray = 10
+        SelectedIndex = -2
+        AutoIndex = True
+        Style_Parent = "text-decoration:none; text-indent:8; font:bold 12px arial; color:555555; cursor:hand"
+        Style_ParentOver = "text-decoration:none; text-indent:8; font:bold 12px arial; color:000000; cursor:hand"
+        Style_Child = "text-decoration:none; text-indent:10; color:6080a0; font:bold 10px verdana; cursor:hand"
+        Style_ChildOver = "text-decoration:none; text-indent:10; color:6080a0; font:bold 10px verdana; cursor:hand"
+        Style_ChildrenBox = ""
+        Style_ParentSelected = "text-decoration:none; text-indent:8; font:bold 12px arial; color:000000; cursor:hand"
+        Style_ChildSelected = "text-decoration:none; text-indent:10; color:6080a0; font:bold 10px verdana; cursor:hand; background-color:efefef"
+        Style_Border = "1px solid #cccccc"
+        Image_Child = "smi/arrow_blank.gif"
+        Image_ChildOver = "smi/arrow_red.gif"
+        Image_ChildSelected = "smi/arrow_blue.gif"
+
+        Randomize()
+
+        numOps = 0
+    End Sub
+
+    ''' <summary>
+    ''' Builds the client script; every variable and function name carries the numOps suffix. Pieces
+    ''' are joined with no line breaks, so everything after the opening comment marker is a single
+    ''' line. Each statement must therefore end with a semicolon or brace, and a // comment would
+    ''' swallow the rest of the script.
+    ''' </summary>
+    Private Function GetScript() As String
+        Dim arr(155) As String
+
+        arr(1) = "<SCRIPT ID=clientEventHandlersJS LANGUAGE=javascript>"
+        arr(2) = "<!--" & Chr(13) & Chr(10)
+        arr(3) = " var SMinitiallyOpenSub" & numOps & " = """ & strParentStyleSelected & """;"
+        arr(4) = " var SMheightToOpen" & numOps & " = " & SubHeight & ";"
+        arr(5) = " var SMspeed" & numOps & " = " & Speed_TimeInterval & ";"
+        arr(6) = " var SMstep" & numOps & " = " & Speed_Step & ";"
+        ' CStr of a Boolean gives "True" or "False", and LCase turns it into a script literal.
+        arr(7) = " var SMableToCloseSub" & numOps & " = " & LCase(CStr(CanClose)) & ";"
+        arr(8) = " var SMobjOpen" & numOps & " = null;"
+        arr(9) = " var SMobj" & numOps & " = null;"
+        arr(10) = " var SMtimer" & numOps & " = null;"
+        arr(11) = " var SMopening" & numOps & " = false;"
+        arr(12) = " var SMisWorking" & numOps & " = false;"
+        arr(13) = " var SMtmpNeedOpen" & numOps & " = 0;"
+        arr(14) = " var SMtmpNeedClose" & numOps & " = 0;"
+        arr(15) = " var SMToOpen" & numOps & " = -1;"
+        arr(24) = " function SMpoc" & numOps & "(SMsubName) {"
+        arr(25) = " SMToOpen" & numOps & " = parseInt(SMheightToOpen" & numOps & ");"
+        arr(26) = " if(SMisWorking" & numOps & " == false) {"
+        arr(27) = " SMobj" & numOps & " = document.getElementById(SMsubName);"
+        ' The box the server rendered open is taken as the open box on the first click only, and
+        ' the name is then cleared. parseInt of its height works because the server writes an
+        ' explicit height into that box's style.
+        arr(28) = " if(SMinitiallyOpenSub" & numOps & " != """") {"
+        arr(29) = " SMobjOpen" & numOps & " = document.getElementById(SMinitiallyOpenSub" & numOps & ");"
+        arr(30) = " SMinitiallyOpenSub" & numOps & " = """";"
+        arr(31) = " }"
+        arr(32) = " if(SMobjOpen" & numOps & " != null) {"
+        arr(33) = " SMtmpNeedClose" & numOps & " = parseInt(SMobjOpen" & numOps & ".style.height);"
+        arr(34) = " }"
+        arr(35) = " SMtimer" & numOps & " = window.setInterval(""SMda" & numOps & "()"", SMspeed" & numOps & ");"
+        arr(36) = " }"
+        arr(37) = " }"
+        arr(38) = " function SMpoc2" & numOps & "(SMsubName, toOpen) {"
+        arr(39) = " SMToOpen" & numOps & " = parseInt(toOpen);"
+        arr(40) = " if(SMisWorking" & numOps & " == false) {"
+        arr(41) = " SMobj" & numOps & " = document.getElementById(SMsubName);"
+        arr(42) = " if(SMinitiallyOpenSub" & numOps & " != """") {"
+        arr(43) = " SMobjOpen" & numOps & " = document.getElementById(SMinitiallyOpenSub" & numOps & ");"
+        arr(44) = " SMinitiallyOpenSub" & numOps & " = """";"
+        arr(45) = " }"
+        arr(46) = " if(SMobjOpen" & numOps & " != null) {"
+        arr(47) = " SMtmpNeedClose" & numOps & " = parseInt(SMobjOpen" & numOps & ".style.height);"
+        arr(48) = " }"
+        arr(49) = " SMtimer" & numOps & " = window.setInterval(""SMda" & numOps & "()"", SMspeed" & numOps & ");"
+        arr(50) = " }"
+        arr(51) = " }"
+        ' Runs on each tick. With nothing open it only opens. If the clicked box is already open,
+        ' it closes it when CanClose is true and otherwise just stops the timer. In any other case
+        ' it opens the new box and closes the old one in the same ticks.
+        arr(52) = " function SMda" & numOps & "() {"
+        arr(53) = " if(SMobjOpen" & numOps & " == null) {"
+        arr(54) = " SMoo" & numOps & "();"
+        arr(55) = " }"
+        arr(56) = " else if(SMobjOpen" & numOps & " == SMobj" & numOps & ") {"
+        arr(57) = " if(SMableToCloseSub" & numOps & " == true) {"
+        arr(58) = " SMco" & numOps & "();"
+        arr(59) = " }"
+        arr(60) = " else {"
+        arr(61) = " window.clearInterval(SMtimer" & numOps & "); }"
+        arr(62) = " }"
+        arr(63) = " else {"
+        arr(64) = " SMoo2" & numOps & "(); }"
+        arr(65) = " }"
+        ' Grows by SMstep while that stays within the target, then snaps to the target. For a
+        ' target of 100 and a step of 30: 30, 60, 90, then 100.
+        arr(67) = " function SMoo" & numOps & "() {"
+        arr(68) = " SMisWorking" & numOps & " = true;"
+        arr(69) = " if(SMToOpen" & numOps & " > 0) {"
+        arr(70) = " SMobj" & numOps & ".style.display = ""block""; }"
+        arr(71) = " if(SMtmpNeedOpen" & numOps & " + SMstep" & numOps & " <= SMToOpen" & numOps & ") {"
+        arr(72) = " SMobj" & numOps & ".style.height = SMtmpNeedOpen" & numOps & " + SMstep" & numOps & ";"
+        arr(73) = " SMtmpNeedOpen" & numOps & " = SMtmpNeedOpen" & numOps & " + SMstep" & numOps & "; }"
+        arr(74) = " else {"
+        arr(75) = " window.clearInterval(SMtimer" & numOps & ");"
+        arr(76) = " SMobj" & numOps & ".style.height = SMToOpen" & numOps & ";"
+        arr(77) = " SMobjOpen" & numOps & " = SMobj" & numOps & ";"
+        arr(78) = " SMtmpNeedOpen" & numOps & " = 0;"
+        arr(79) = " SMisWorking" & numOps & " = false;"
+        arr(80) = " SMToOpen" & numOps & " = -1;"
+        arr(81) = " }"
+        arr(82) = " }"
+        arr(90) = " function SMco" & numOps & "() {"
+        arr(91) = " SMisWorking" & numOps & " = true;"
+        ' Closing stops once one more step would leave less than a step; the box is then hidden
+        ' and its height set to 1.
+        arr(93) = " if(SMtmpNeedClose" & numOps & " - SMstep" & numOps & " < SMstep" & numOps & ") {"
+        arr(94) = " window.clearInterval(SMtimer" & numOps & ");"
+        arr(95) = " SMobjOpen" & numOps & ".style.display = ""none"";"
+        arr(96) = " SMobjOpen" & numOps & ".style.height = 1;"
+        arr(97) = " SMobjOpen" & numOps & " = null;"
+        arr(98) = " SMisWorking" & numOps & " = false;"
+        arr(99) = " SMtmpNeedClose" & numOps & " = 0;"
+        arr(100) = " }"
+        arr(101) = " else {"
+        arr(102) = " SMobjOpen" & numOps & ".style.height = SMtmpNeedClose" & numOps & " - SMstep" & numOps & "; }"
+        arr(103) = " SMtmpNeedClose" & numOps & " = SMtmpNeedClose" & numOps & " - SMstep" & numOps & ";"
+        arr(104) = " }"
+        arr(113) = " function SMoo2" & numOps & "() {"
+        arr(114) = " SMisWorking" & numOps & " = true;"
+        arr(115) = " if(SMToOpen" & numOps & " > 0) {"
+        arr(116) = " SMobj" & numOps & ".style.display = ""block""; }"
+        arr(118) = " if(SMtmpNeedOpen" & numOps & " + SMstep" & numOps & " <= SMToOpen" & numOps & ") {"
+        arr(119) = " SMobj" & numOps & ".style.height = SMtmpNeedOpen" & numOps & " + SMstep" & numOps & ";"
+        arr(120) = " SMtmpNeedOpen" & numOps & " = SMtmpNeedOpen" & numOps & " + SMstep" & numOps & ";"
+        arr(121) = " }"
+        ' The old box shrinks while it stays at least 1 pixel high. The timer stops only when both
+        ' the opening and the closing have run out.
+        arr(122) = " if(SMtmpNeedClose" & numOps & " - SMstep" & numOps & " >= 1) {"
+        arr(123) = " SMobjOpen" & numOps & ".style.height = SMtmpNeedClose" & numOps & " - SMstep" & numOps & ";"
+        arr(124) = " SMtmpNeedClose" & numOps & " = SMtmpNeedClose" & numOps & " - SMstep" & numOps & ";"
+        arr(125) = " }"
+        arr(126) = " else {"
+        arr(127) = " SMobjOpen" & numOps & ".style.display = ""none"";"
+        arr(128) = " if(SMtmpNeedOpen" & numOps & " + SMstep" & numOps & " > SMToOpen" & numOps & " && SMtmpNeedClose" & numOps & " - SMstep" & numOps & " < 1) {"
+        arr(129) = " window.clearInterval(SMtimer" & numOps & ");"
+        arr(130) = " SMobj" & numOps & ".style.height = SMToOpen" & numOps & ";"
+        arr(131) = " SMobjOpen" & numOps & ".style.display = ""none"";"
+        arr(132) = " SMobjOpen" & numOps & ".style.height = 1;"
+        arr(133) = " SMobjOpen" & numOps & " = null;"
+        arr(134) = " SMobjOpen" & numOps & " = SMobj" & numOps & ";"
+        arr(135) = " SMtmpNeedOpen" & numOps & " = 0;"
+        arr(136) = " SMtmpNeedClose" & numOps & " = 0;"
+        arr(137) = " SMisWorking" & numOps & " = false;"
+        arr(138) = " SMToClose" & numOps & " = -1;"
+        arr(139) = " }"
+        arr(140) = " }"
+        arr(141) = " }"
+        ' An empty style or image argument leaves that part unchanged. The image is found by the
+        ' element's id plus "I", so every img id must be its div id with "I" appended.
+        arr(142) = " function SMcs" & numOps & "(SMobj, SMstyle, SMimage) {" & " if(SMstyle != """") {" & " SMobj.className = SMstyle; }" & " if(SMimage != """") {" & " (document.getElementById(SMobj.id + ""I"")).src = SMimage; " & " }" & " }"
+        arr(144) = "//-->"
+        arr(145) = "</SCRIPT>"
+
+        GetScript = Join(arr, "")
+    End Function
+End Class
