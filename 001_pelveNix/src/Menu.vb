@@ -74,8 +74,9 @@ Public Class Menu
         tString1 = 1
         ' Slots are addressed by fixed or running indexes, and many stay unset. Join writes unset
         ' slots as empty text, so the gaps add nothing to the output. The size comes from the
-        ' capacity p_CountArray, not the item count: the default of 10 gives slots 0 to 160.
-        ReDim p_FullArray(p_CountArray * 13 + 30)
+        ' capacity p_CountArray, not the item count: a linked parent with hover handlers fills
+        ' 15 slots, and the default of 10 gives slots 0 to 180.
+        ReDim p_FullArray(p_CountArray * 15 + 30)
 
         p_FullArray(0) = GetHead()
         p_FullArray(2) = "<table border=0 cellspacing=0 cellpadding=0 style=""border-left:" & Style_Border & "; border-right:" & Style_Border & "; border-bottom:" & Style_Border & ";""><tr><td>"
@@ -286,17 +287,15 @@ Public Class Menu
                 tString2 = tString2 + 1
 
                 If p_DataArray(2, i) <> "" Then
-                    ' tInit counts parents and linked children so far, so the number a child link
-                    ' carries does not count unlinked children.
                     tInit = tInit + 1
                     p_FullArray(SubPartOps) = "<a href=""" & p_DataArray(2, i) & ""
 
                     SubPartOps = SubPartOps + 1
                     If AutoIndex = strRange Then
                         If InStr(1, p_DataArray(2, i), "?") = 0 Then
-                            p_FullArray(SubPartOps) = "?sm=" & tInit & """"
+                            p_FullArray(SubPartOps) = "?sm=" & tString2 & """"
                         Else
-                            p_FullArray(SubPartOps) = "&sm=" & tInit & """"
+                            p_FullArray(SubPartOps) = "&sm=" & tString2 & """"
                         End If
                     Else
                         p_FullArray(SubPartOps) = """"
