@@ -70,9 +70,10 @@ namespace Telerik.RadPanelbar
    // The text is encoded as ASCII, so characters outside ASCII become "?" before validation.
    MemoryStream ms=new MemoryStream(Encoding.ASCII.GetBytes(xmlDoc.OuterXml));
    XmlTextReader xr = new XmlTextReader(ms);
-   xr.XmlResolver = null;
+   // A null resolver would also keep the validator from the schema added above, so every node
+   // would fail; this one resolves nothing outside, and an external DTD or schema is refused.
    XmlValidatingReader xsr = new XmlValidatingReader(xr);
-   xsr.XmlResolver = null;
+   xsr.XmlResolver = new System.Xml.Resolvers.XmlPreloadedResolver(System.Xml.Resolvers.XmlKnownDtds.None);
    xsr.Schemas.Add(xsc);
    xsr.ValidationEventHandler += new ValidationEventHandler(ValidateHandler);
    // Reads to the end so that every node is validated.
