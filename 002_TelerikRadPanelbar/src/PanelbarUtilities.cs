@@ -83,9 +83,11 @@ namespace Telerik.RadPanelbar
   }
 
   /// <summary>
-  /// The flag and message are static and shared by every request and every control instance.
+  /// The flag and message are kept per thread, so a request reads the result of its own validation.
   /// </summary>
+  [ThreadStatic]
   public  static string message = "";
+  [ThreadStatic]
   private  static bool validateSuccess; 
   public static  void ValidateHandler(object sender, ValidationEventArgs args)
   {
