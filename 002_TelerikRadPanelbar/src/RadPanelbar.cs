@@ -530,6 +530,7 @@ namespace Telerik.RadPanelbar
 
   protected override void OnPreRender(EventArgs e)
   {
+   base.OnPreRender(e);
    // The shared script is registered once per page, under one key, for all instances.
    if(radPanelbarForm!=null && !Page.IsClientScriptBlockRegistered("RadPanelbarScript"))
    {

@@ -41,7 +41,8 @@ public class PanelbarSite : IDisposable
    "<Panelbar><Header Text=\"Fruit\"><Item Text=\"Apple\" Href=\"apple.aspx\" /><Item Text=\"Pear\" /></Header>" +
    "<Header Text=\"Vegetables\"><Item Text=\"Leek\" Href=\"leek.aspx\" /></Header></Panelbar>");
   File.WriteAllText(Path.Combine(Folder, "invalid.xml"), "<Panelbar><Header><Item Text=\"Apple\" /></Header></Panelbar>");
-  Write("Bar.aspx", "<form runat=\"server\"><rad:RadPanelbar ID=\"Bar\" runat=\"server\" ContentFile=\"~/content.xml\" Width=\"300px\"" +
+  Write("Bar.aspx", "<script runat=\"server\">void Page_Init(object s, EventArgs e) { Bar.PreRender += delegate { Response.Write(\"Bar PreRender raised\"); }; }</script>" +
+   "<form runat=\"server\"><rad:RadPanelbar ID=\"Bar\" runat=\"server\" ContentFile=\"~/content.xml\" Width=\"300px\"" +
    " HeaderColor=\"#112233\" HeaderBackGroundColor=\"#223344\" HeaderBackGroundColorOver=\"#334455\" ItemColor=\"#445566\"" +
    " ItemColorOver=\"#556677\" ItemBackGroundColor=\"#667788\" MenuBorderColor=\"#778899\" ItemFont-Italic=\"true\" /></form>");
   Write("Two.aspx", "<form runat=\"server\"><rad:RadPanelbar ID=\"First\" runat=\"server\" ContentFile=\"~/content.xml\" />" +
@@ -94,6 +95,7 @@ public class PanelbarPageTests : IClassFixture<PanelbarSite>
    "var itemBackGroundColorBar = \"#667788\"; var menuBorderWidthBar = 1;", html);
   Assert.Contains("onmouseover=\"RadPanelbarHeaderOver(this, 'Bar')\"", html);
   Assert.Contains("function RadPanelbarHeaderOver(", html);
+  Assert.Contains("Bar PreRender raised", html);
  }
 
  [Fact]
