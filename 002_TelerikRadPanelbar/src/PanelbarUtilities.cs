@@ -67,9 +67,9 @@ namespace Telerik.RadPanelbar
    validateSuccess = true;
    XmlSchemaCollection xsc= new XmlSchemaCollection();
    xsc.Add("",xsdDoc);
-   // The text is encoded as ASCII, so characters outside ASCII become "?" before validation.
-   MemoryStream ms=new MemoryStream(Encoding.ASCII.GetBytes(xmlDoc.OuterXml));
-   XmlTextReader xr = new XmlTextReader(ms);
+   // The text is read as it is, so characters outside ASCII reach the validator unchanged.
+   StringReader sr=new StringReader(xmlDoc.OuterXml);
+   XmlTextReader xr = new XmlTextReader(sr);
    // A null resolver would also keep the validator from the schema added above, so every node
    // would fail; this one resolves nothing outside, and an external DTD or schema is refused.
    XmlValidatingReader xsr = new XmlValidatingReader(xr);

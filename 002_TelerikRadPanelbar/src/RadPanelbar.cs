@@ -27,10 +27,6 @@ namespace Telerik.RadPanelbar
  {
   //PRIVATE MEMBERS
   private string _panelbarID="";
-  /// <summary>
-  /// Width and Height both read and write this one field, so setting Height changes the rendered
-  /// width.
-  /// </summary>
   private Unit _panelbarWidth = Unit.Pixel(200);
   private Color _headerColor = Color.White;
   private Color _headerBackGroundColor = Color.FromArgb(209,52,52);
@@ -95,9 +91,9 @@ namespace Telerik.RadPanelbar
 
 
   [
-   DefaultValue(typeof(Unit), "200px"),
+   DefaultValue(typeof(Unit), ""),
    Category(""), 
-   Description("Specifies the width of the RadPanelbar."),
+   Description("Specifies the height of the RadPanelbar."),
    TypeConverter(typeof(UnitConverter)),
    Bindable(false),
    Browsable(false)
@@ -106,11 +102,11 @@ namespace Telerik.RadPanelbar
   {
    get 
    { 
-    return _panelbarWidth; 
+    return base.Height; 
    }
    set 
    { 
-    _panelbarWidth = value; 
+    base.Height = value; 
    }
   }
 
@@ -140,7 +136,7 @@ namespace Telerik.RadPanelbar
 
 
   [
-   DefaultValue(typeof(Color), "White"),
+   DefaultValue(typeof(Color), ""),
    Category("Panelbar Settings"), 
    Description("Specifies the color of the RadPanelbar border."),
    Bindable(true),
