@@ -475,7 +475,9 @@ Public Class Menu
 
         Randomize()
 
-        numOps = 0
+        ' A random four-digit suffix keeps the names of two menus on one page apart; the fixed
+        ' width keeps SMpoc2 of one menu from meeting SMpoc of another.
+        numOps = Int(Rnd() * 9000) + 1000
     End Sub
 
     ''' <summary>

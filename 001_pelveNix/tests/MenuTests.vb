@@ -9,9 +9,14 @@ Public Class MenuTests
         Return m
     End Function
 
+    ' The number that ends every name of the menu, read off its style sheet.
+    Private Shared Function Suffix(ByVal html As String) As String
+        Return Regex.Match(html, "\.SM_p(\d+) \{").Groups(1).Value
+    End Function
+
     ' The markup of each parent, from its row up to the end of its box.
     Private Shared Function Boxes(ByVal html As String) As String()
-        Return Split(html, "<div class=""SMEmptyDiv0""></div></div>")
+        Return Split(html, "<div class=""SMEmptyDiv" & Suffix(html) & """></div></div>")
     End Function
 
     ' The div of the item whose label is given, from its opening tag to the label.
@@ -23,14 +28,15 @@ Public Class MenuTests
 
     ' The box that the script takes as open at start.
     Private Shared Function OpenBox(ByVal html As String) As String
-        Return Regex.Match(html, "var SMinitiallyOpenSub0 = ""(\w*)"";").Groups(1).Value
+        Return Regex.Match(html, "var SMinitiallyOpenSub" & Suffix(html) & " = ""(\w*)"";").Groups(1).Value
     End Function
 
     <Fact>
     Public Sub EachChildRendersInsideItsParentsBox()
-        Dim parts() As String = Boxes(TwoParents().HTML())
+        Dim html As String = TwoParents().HTML()
+        Dim parts() As String = Boxes(html)
         Assert.Equal(3, parts.Length)
-        Assert.Contains(">Alpha</div><div id=""SM01Sub""", parts(0))
+        Assert.Contains(">Alpha</div><div id=""SM" & Suffix(html) & "1Sub""", parts(0))
         Assert.Contains("Alpha One</div>", parts(0))
         Assert.DoesNotContain("Beta", parts(0))
         Assert.Contains("Beta</div>", parts(1))
@@ -43,7 +49,7 @@ Public Class MenuTests
         m.SelectedIndex = 3
         Dim html As String = m.HTML()
         Dim beta As String = ItemDiv(html, "Beta")
-        Assert.Contains("class=""SM_ps0""", beta)
+        Assert.Contains("class=""SM_ps" & Suffix(html) & """", beta)
         Assert.DoesNotContain("onmouseover", beta)
         Assert.Contains("<div id=""" & OpenBox(html) & """ style=""width:100; height:100; display:block;", Boxes(html)(1))
         Assert.Contains("height:0; display:none;", Boxes(html)(0))
@@ -54,11 +60,12 @@ Public Class MenuTests
         Dim m As Menu = TwoParents()
         m.SelectedIndex = 4
         Dim html As String = m.HTML()
-        Assert.Contains("class=""SM_cs0""", ItemDiv(html, "Beta One"))
+        Dim n As String = Suffix(html)
+        Assert.Contains("class=""SM_cs" & n & """", ItemDiv(html, "Beta One"))
         Assert.Contains("smi/arrow_blue.gif", ItemDiv(html, "Beta One"))
-        Assert.Contains("class=""SM_ps0""", ItemDiv(html, "Beta"))
+        Assert.Contains("class=""SM_ps" & n & """", ItemDiv(html, "Beta"))
         Assert.Contains("<div id=""" & OpenBox(html) & """ style=""width:100; height:100; display:block;", Boxes(html)(1))
-        Assert.Contains("class=""SM_c0""", ItemDiv(html, "Alpha One"))
+        Assert.Contains("class=""SM_c" & n & """", ItemDiv(html, "Alpha One"))
     End Sub
 
     <Fact>
@@ -72,7 +79,7 @@ Public Class MenuTests
         Assert.Equal("", OpenBox(html))
         m.SelectedIndex = 1
         html = m.HTML()
-        Assert.Contains("class=""SM_ps0""", ItemDiv(html, "Home"))
+        Assert.Contains("class=""SM_ps" & Suffix(html) & """", ItemDiv(html, "Home"))
         Assert.DoesNotContain("display:block", html)
     End Sub
 
@@ -104,8 +111,8 @@ Public Class MenuTests
         Assert.Contains("<a href=""news.aspx?sm=3"">", m.HTML())
         m.SelectedIndex = 3
         Dim html As String = m.HTML()
-        Assert.Contains("class=""SM_cs0""", ItemDiv(html, "News"))
-        Assert.Contains("class=""SM_c0""", ItemDiv(html, "Intro"))
+        Assert.Contains("class=""SM_cs" & Suffix(html) & """", ItemDiv(html, "News"))
+        Assert.Contains("class=""SM_c" & Suffix(html) & """", ItemDiv(html, "Intro"))
     End Sub
 
     <Fact>
@@ -126,14 +133,15 @@ Public Class MenuTests
         m.AddChild("Leaf", "leaf.aspx")
         m.AddParent("Short")
         Dim html As String = m.HTML()
-        Assert.Contains(".SM_p0 {width:240; position:relative; top:0;border-top:2px dotted blue; color:red;}", html)
-        Assert.Contains(".SM_c0 {width:240; border-top:2px dotted blue; color:green;}", html)
-        Assert.Contains(".SM_cb0 {background:yellow;}", html)
-        Assert.Contains(" var SMheightToOpen0 = 80; var SMspeed0 = 20; var SMstep0 = 7; var SMableToCloseSub0 = true;", html)
-        Assert.Contains("onclick='SMpoc20(""SM01Sub"", 150)'", html)
-        Assert.Contains("onclick='SMpoc0(""SM0", ItemDiv(html, "Short"))
-        Assert.Contains("SMcs0(this, ""SM_co0"", ""co.gif"")", ItemDiv(html, "Leaf"))
-        Assert.Contains("<img id=""SM0", ItemDiv(html, "Leaf"))
+        Dim n As String = Suffix(html)
+        Assert.Contains(".SM_p" & n & " {width:240; position:relative; top:0;border-top:2px dotted blue; color:red;}", html)
+        Assert.Contains(".SM_c" & n & " {width:240; border-top:2px dotted blue; color:green;}", html)
+        Assert.Contains(".SM_cb" & n & " {background:yellow;}", html)
+        Assert.Contains(" var SMheightToOpen" & n & " = 80; var SMspeed" & n & " = 20; var SMstep" & n & " = 7; var SMableToCloseSub" & n & " = true;", html)
+        Assert.Contains("onclick='SMpoc2" & n & "(""SM" & n & "1Sub"", 150)'", html)
+        Assert.Contains("onclick='SMpoc" & n & "(""SM" & n, ItemDiv(html, "Short"))
+        Assert.Contains("SMcs" & n & "(this, ""SM_co" & n & """, ""co.gif"")", ItemDiv(html, "Leaf"))
+        Assert.Contains("<img id=""SM" & n, ItemDiv(html, "Leaf"))
         Assert.Contains("src=""c.gif""", ItemDiv(html, "Leaf"))
     End Sub
 
