@@ -57,21 +57,21 @@ Public Class Menu
     ''' alike; the default of -2 matches none.
     ''' </summary>
     Public Function HTML() As String
-        Dim i, m, tString1, tString2 As Long
-        Dim lngArrayCount As Long
+        Dim i, m, lngParentId, lngPosition As Long
+        Dim lngParentBoxSlot As Long
         Dim tInit As Long
         Dim strRange As Boolean
         strRange = True
-        lngArrayCount = 18
-        tString2 = 1
-        Dim lastSelectedParentIndex As Long = 0
+        lngParentBoxSlot = 18
+        lngPosition = 1
+        Dim lastParentIndex As Long = 0
         tInit = 1
-        Dim t_ParentOver As Long
-        t_ParentOver = 0
-        Dim SubPart As Long
-        Dim objParentImg As Long
-        Dim SubPartOps As Long
-        tString1 = 1
+        Dim lngParentClassSlot As Long
+        lngParentClassSlot = 0
+        Dim lngParentHoverSlot As Long
+        Dim lngParentImageSlot As Long
+        Dim lngSlot As Long
+        lngParentId = 1
         ' Slots are addressed by fixed or running indexes, and many stay unset. Join writes unset
         ' slots as empty text, so the gaps add nothing to the output. The size comes from the
         ' capacity p_CountArray, not the item count: a linked parent with hover handlers fills
@@ -107,11 +107,11 @@ Public Class Menu
         End If
         p_FullArray(6) = "<div id=""SM" & numOps & "1"""
 
-        If tString2 = SelectedIndex Then
+        If lngPosition = SelectedIndex Then
             p_FullArray(7) = " class=""SM_ps" & numOps & """ "
         Else
             p_FullArray(7) = " class=""SM_p" & numOps & """ "
-            t_ParentOver = 7
+            lngParentClassSlot = 7
         End If
         ' Row 3 holds the third argument of AddParent. When it is set, it is passed to SMpoc2 and
         ' used as this box's open height instead of SubHeight.
@@ -121,8 +121,8 @@ Public Class Menu
             p_FullArray(8) = "onclick='SMpoc2" & numOps & "(""SM" & numOps & "1Sub"", " & p_DataArray(3, 0) & ")' "
         End If
 
-        If tString2 <> SelectedIndex Then
-            SubPart = 9
+        If lngPosition <> SelectedIndex Then
+            lngParentHoverSlot = 9
             ' No hover handlers are written when the hover look equals the normal look. Selected
             ' parents never get them, so they keep the selected style.
             If Style_Parent = Style_ParentOver And Image_Parent = Image_ParentOver Then
@@ -135,9 +135,9 @@ Public Class Menu
             p_FullArray(9) = ">"
         End If
 
-        objParentImg = 14
+        lngParentImageSlot = 14
 
-        If tString2 = SelectedIndex Then
+        If lngPosition = SelectedIndex Then
             If Image_ParentSelected <> "" Then
                 p_FullArray(14) = "<img id=""SM" & numOps & "1I"" src=""" & Image_ParentSelected & """ border=""0"">"
             End If
@@ -156,7 +156,7 @@ Public Class Menu
 
         ' A selected parent renders its box open only when it has no link. strParentStyleSelected
         ' tells the script which box starts open.
-        If tString2 = SelectedIndex And p_DataArray(2, 0) = "" Then
+        If lngPosition = SelectedIndex And p_DataArray(2, 0) = "" Then
             If p_DataArray(3, 0) = "" Then
                 p_FullArray(18) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
             Else
@@ -166,235 +166,235 @@ Public Class Menu
             strParentStyleSelected = "SM" & numOps & "1Sub"
         End If
 
-        SubPartOps = 19
+        lngSlot = 19
 
         For i = 1 To p_LastElement - 1
             If p_DataArray(0, i) = "1" Then
-                tString2 = tString2 + 1
+                lngPosition = lngPosition + 1
                 tInit = tInit + 1
-                lastSelectedParentIndex = i
+                lastParentIndex = i
                 ' The two closing divs end the previous parent's SMEmptyDiv and its Sub box, then
                 ' a new table row begins.
-                p_FullArray(SubPartOps) = "<div class=""SMEmptyDiv" & numOps & """></div></div></td></tr><tr><td>"
+                p_FullArray(lngSlot) = "<div class=""SMEmptyDiv" & numOps & """></div></div></td></tr><tr><td>"
 
-                SubPartOps = SubPartOps + 1
+                lngSlot = lngSlot + 1
                 If p_DataArray(2, i) <> "" Then
-                    p_FullArray(SubPartOps) = "<a href=""" & p_DataArray(2, i) & ""
+                    p_FullArray(lngSlot) = "<a href=""" & p_DataArray(2, i) & ""
 
-                    SubPartOps = SubPartOps + 1
+                    lngSlot = lngSlot + 1
 
                     If AutoIndex = strRange Then
                         If InStr(1, p_DataArray(2, i), "?") = 0 Then
-                            ' Parents carry their 1-based position; inside the loop tString2
+                            ' Parents carry their 1-based position; inside the loop lngPosition
                             ' always equals i + 1.
-                            p_FullArray(SubPartOps) = "?sm=" & i + 1 & """"
+                            p_FullArray(lngSlot) = "?sm=" & i + 1 & """"
                         Else
-                            p_FullArray(SubPartOps) = "&sm=" & i + 1 & """"
+                            p_FullArray(lngSlot) = "&sm=" & i + 1 & """"
                         End If
                     Else
-                        p_FullArray(SubPartOps) = """"
+                        p_FullArray(lngSlot) = """"
                     End If
 
-                    SubPartOps = SubPartOps + 1
+                    lngSlot = lngSlot + 1
 
                     If URLTarget <> "" Then
-                        p_FullArray(SubPartOps) = " target=""" & URLTarget & """>"
+                        p_FullArray(lngSlot) = " target=""" & URLTarget & """>"
                     Else
-                        p_FullArray(SubPartOps) = ">"
+                        p_FullArray(lngSlot) = ">"
                     End If
                 End If
-                SubPartOps = SubPartOps + 1
-                tString1 = SubPartOps
+                lngSlot = lngSlot + 1
+                lngParentId = lngSlot
                 ' Later parents use their slot index as the id number, so ids are unique within
                 ' one render; the first parent uses 1.
-                p_FullArray(SubPartOps) = "<div id=""SM" & numOps & "" & SubPartOps & """"
+                p_FullArray(lngSlot) = "<div id=""SM" & numOps & "" & lngSlot & """"
 
-                SubPartOps = SubPartOps + 1
+                lngSlot = lngSlot + 1
 
                 If i + 1 = SelectedIndex Then
-                    t_ParentOver = SubPartOps
-                    p_FullArray(SubPartOps) = " class=""SM_ps" & numOps & """ "
+                    lngParentClassSlot = lngSlot
+                    p_FullArray(lngSlot) = " class=""SM_ps" & numOps & """ "
                 Else
-                    t_ParentOver = SubPartOps
-                    p_FullArray(SubPartOps) = " class=""SM_p" & numOps & """ "
+                    lngParentClassSlot = lngSlot
+                    p_FullArray(lngSlot) = " class=""SM_p" & numOps & """ "
                 End If
-                SubPartOps = SubPartOps + 1
+                lngSlot = lngSlot + 1
                 If p_DataArray(3, i) = "" Then
-                    p_FullArray(SubPartOps) = "onclick='SMpoc" & numOps & "(""SM" & numOps & "" & tString1 & "Sub"")' "
+                    p_FullArray(lngSlot) = "onclick='SMpoc" & numOps & "(""SM" & numOps & "" & lngParentId & "Sub"")' "
                 Else
-                    p_FullArray(SubPartOps) = "onclick='SMpoc2" & numOps & "(""SM" & numOps & "" & tString1 & "Sub"", " & p_DataArray(3, i) & ")' "
+                    p_FullArray(lngSlot) = "onclick='SMpoc2" & numOps & "(""SM" & numOps & "" & lngParentId & "Sub"", " & p_DataArray(3, i) & ")' "
                 End If
 
-                SubPartOps = SubPartOps + 1
+                lngSlot = lngSlot + 1
 
-                If tString2 <> SelectedIndex Then
-                    SubPart = SubPartOps
+                If lngPosition <> SelectedIndex Then
+                    lngParentHoverSlot = lngSlot
 
                     If Style_Parent = Style_ParentOver And Image_Parent = Image_ParentOver Then
-                        p_FullArray(SubPartOps) = ">"
+                        p_FullArray(lngSlot) = ">"
                     Else
-                        p_FullArray(SubPartOps) = "onmouseover='SMcs" & numOps & "(this, ""SM_po" & numOps & """, """ & Image_ParentOver & """)' "
-                        SubPartOps = SubPartOps + 1
-                        p_FullArray(SubPartOps) = "onmouseout='SMcs" & numOps & "(this, ""SM_p" & numOps & """, """ & Image_Parent & """)'>"
+                        p_FullArray(lngSlot) = "onmouseover='SMcs" & numOps & "(this, ""SM_po" & numOps & """, """ & Image_ParentOver & """)' "
+                        lngSlot = lngSlot + 1
+                        p_FullArray(lngSlot) = "onmouseout='SMcs" & numOps & "(this, ""SM_p" & numOps & """, """ & Image_Parent & """)'>"
                     End If
                 Else
-                    p_FullArray(SubPartOps) = ">"
+                    p_FullArray(lngSlot) = ">"
                 End If
-                SubPartOps = SubPartOps + 1
+                lngSlot = lngSlot + 1
 
-                objParentImg = SubPartOps
+                lngParentImageSlot = lngSlot
 
-                If tString2 = SelectedIndex Then
+                If lngPosition = SelectedIndex Then
                     If Image_ParentSelected <> "" Then
-                        p_FullArray(SubPartOps) = "<img id=""SM" & numOps & "" & tString1 & "I"" src=""" & Image_ParentSelected & """ border=""0"">"
+                        p_FullArray(lngSlot) = "<img id=""SM" & numOps & "" & lngParentId & "I"" src=""" & Image_ParentSelected & """ border=""0"">"
                     End If
                 Else
                     If Image_Parent <> "" Then
-                        p_FullArray(SubPartOps) = "<img id=""SM" & numOps & "" & tString1 & "I"" src=""" & Image_Parent & """ border=""0"">"
+                        p_FullArray(lngSlot) = "<img id=""SM" & numOps & "" & lngParentId & "I"" src=""" & Image_Parent & """ border=""0"">"
                     End If
                 End If
-                SubPartOps = SubPartOps + 1
-                p_FullArray(SubPartOps) = p_DataArray(1, i)
-                SubPartOps = SubPartOps + 1
-                p_FullArray(SubPartOps) = "</div>"
+                lngSlot = lngSlot + 1
+                p_FullArray(lngSlot) = p_DataArray(1, i)
+                lngSlot = lngSlot + 1
+                p_FullArray(lngSlot) = "</div>"
 
                 If p_DataArray(2, i) <> "" Then
-                    SubPartOps = SubPartOps + 1
-                    p_FullArray(SubPartOps) = "</a>"
+                    lngSlot = lngSlot + 1
+                    p_FullArray(lngSlot) = "</a>"
                 End If
 
-                SubPartOps = SubPartOps + 1
-                p_FullArray(SubPartOps) = "<div id=""SM" & numOps & "" & tString1 & "Sub"""
-                SubPartOps = SubPartOps + 1
+                lngSlot = lngSlot + 1
+                p_FullArray(lngSlot) = "<div id=""SM" & numOps & "" & lngParentId & "Sub"""
+                lngSlot = lngSlot + 1
 
                 ' This is the slot of the parent's box style, kept so a selected child can rewrite
                 ' it to render open.
-                lngArrayCount = SubPartOps
+                lngParentBoxSlot = lngSlot
 
-                p_FullArray(SubPartOps) = " style=""width:" & Width & "; height:0; display:none; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                p_FullArray(lngSlot) = " style=""width:" & Width & "; height:0; display:none; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
 
-                If tString2 = SelectedIndex Then
+                If lngPosition = SelectedIndex Then
                     If p_DataArray(3, i) = "" Then
-                        p_FullArray(lngArrayCount) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
                     Else
-                        p_FullArray(lngArrayCount) = " style=""width:" & Width & "; height:" & p_DataArray(3, i) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & p_DataArray(3, i) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
                     End If
 
-                    strParentStyleSelected = "SM" & numOps & "" & tString1 & "Sub"
+                    strParentStyleSelected = "SM" & numOps & "" & lngParentId & "Sub"
                 End If
             Else
-                m = SubPartOps
-                tString2 = tString2 + 1
+                m = lngSlot
+                lngPosition = lngPosition + 1
 
                 If p_DataArray(2, i) <> "" Then
                     tInit = tInit + 1
-                    p_FullArray(SubPartOps) = "<a href=""" & p_DataArray(2, i) & ""
+                    p_FullArray(lngSlot) = "<a href=""" & p_DataArray(2, i) & ""
 
-                    SubPartOps = SubPartOps + 1
+                    lngSlot = lngSlot + 1
                     If AutoIndex = strRange Then
                         If InStr(1, p_DataArray(2, i), "?") = 0 Then
-                            p_FullArray(SubPartOps) = "?sm=" & tString2 & """"
+                            p_FullArray(lngSlot) = "?sm=" & lngPosition & """"
                         Else
-                            p_FullArray(SubPartOps) = "&sm=" & tString2 & """"
+                            p_FullArray(lngSlot) = "&sm=" & lngPosition & """"
                         End If
                     Else
-                        p_FullArray(SubPartOps) = """"
+                        p_FullArray(lngSlot) = """"
                     End If
 
-                    SubPartOps = SubPartOps + 1
+                    lngSlot = lngSlot + 1
                     If URLTarget <> "" Then
-                        p_FullArray(SubPartOps) = " target=""" & URLTarget & """>"
+                        p_FullArray(lngSlot) = " target=""" & URLTarget & """>"
                     Else
-                        p_FullArray(SubPartOps) = ">"
+                        p_FullArray(lngSlot) = ">"
                     End If
                 End If
 
-                SubPartOps = SubPartOps + 1
+                lngSlot = lngSlot + 1
                 ' Child ids contain the slot index m twice. The img id below adds "I" so that SMcs
                 ' can find it.
-                p_FullArray(SubPartOps) = "<div id=""SM" & numOps & "" & m & "Sub" & m & """"
-                SubPartOps = SubPartOps + 1
+                p_FullArray(lngSlot) = "<div id=""SM" & numOps & "" & m & "Sub" & m & """"
+                lngSlot = lngSlot + 1
 
                 ' A selected child reaches back into its parent's slots recorded earlier
-                ' (t_ParentOver, SubPart, objParentImg, lngArrayCount). It uses them to restyle
-                ' that parent as selected, drop its hover handlers and render its box open. This
-                ' happens only when that parent has no link.
-                If tString2 = SelectedIndex And p_DataArray(2, lastSelectedParentIndex) = "" Then
-                    p_FullArray(SubPartOps) = " class=""SM_cs" & numOps & """"
-                    p_FullArray(t_ParentOver) = " class=""SM_ps" & numOps & """ "
-                    p_FullArray(SubPart) = ">"
-                    p_FullArray(SubPart + 1) = ""
+                ' (lngParentClassSlot, lngParentHoverSlot, lngParentImageSlot, lngParentBoxSlot).
+                ' It uses them to restyle that parent as selected, drop its hover handlers and
+                ' render its box open. This happens only when that parent has no link.
+                If lngPosition = SelectedIndex And p_DataArray(2, lastParentIndex) = "" Then
+                    p_FullArray(lngSlot) = " class=""SM_cs" & numOps & """"
+                    p_FullArray(lngParentClassSlot) = " class=""SM_ps" & numOps & """ "
+                    p_FullArray(lngParentHoverSlot) = ">"
+                    p_FullArray(lngParentHoverSlot + 1) = ""
                     If Image_ParentSelected <> "" Then
-                        p_FullArray(objParentImg) = "<img src=""" & Image_ParentSelected & """>"
+                        p_FullArray(lngParentImageSlot) = "<img src=""" & Image_ParentSelected & """>"
                     End If
 
-                    If p_DataArray(3, lastSelectedParentIndex) = "" Then
-                        p_FullArray(lngArrayCount) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                    If p_DataArray(3, lastParentIndex) = "" Then
+                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
                     Else
-                        p_FullArray(lngArrayCount) = " style=""width:" & Width & "; height:" & p_DataArray(3, lastSelectedParentIndex) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & p_DataArray(3, lastParentIndex) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
                     End If
-                    strParentStyleSelected = "SM" & numOps & "" & tString1 & "Sub"
+                    strParentStyleSelected = "SM" & numOps & "" & lngParentId & "Sub"
                 Else
-                    p_FullArray(SubPartOps) = " class=""SM_c" & numOps & """"
+                    p_FullArray(lngSlot) = " class=""SM_c" & numOps & """"
                 End If
-                SubPartOps = SubPartOps + 1
-                If tString2 <> SelectedIndex Then
+                lngSlot = lngSlot + 1
+                If lngPosition <> SelectedIndex Then
                     If Style_Child = Style_ChildOver And Image_Child = Image_ChildOver Then
-                        p_FullArray(SubPartOps) = ">"
+                        p_FullArray(lngSlot) = ">"
                     ElseIf CBool(p_DataArray(4, i)) = strRange Then
-                        p_FullArray(SubPartOps) = " onmouseover='SMcs" & numOps & "(this, ""SM_co" & numOps & """, """ & Image_ChildOver & """)' "
-                        SubPartOps = SubPartOps + 1
-                        p_FullArray(SubPartOps) = "onmouseout='SMcs" & numOps & "(this, ""SM_c" & numOps & """, """ & Image_Child & """)'>"
+                        p_FullArray(lngSlot) = " onmouseover='SMcs" & numOps & "(this, ""SM_co" & numOps & """, """ & Image_ChildOver & """)' "
+                        lngSlot = lngSlot + 1
+                        p_FullArray(lngSlot) = "onmouseout='SMcs" & numOps & "(this, ""SM_c" & numOps & """, """ & Image_Child & """)'>"
                     Else
-                        p_FullArray(SubPartOps) = " onmouseover='SMcs" & numOps & "(this, ""SM_co" & numOps & """, """")' "
-                        SubPartOps = SubPartOps + 1
-                        p_FullArray(SubPartOps) = "onmouseout='SMcs" & numOps & "(this, ""SM_c" & numOps & """, """")'>"
+                        p_FullArray(lngSlot) = " onmouseover='SMcs" & numOps & "(this, ""SM_co" & numOps & """, """")' "
+                        lngSlot = lngSlot + 1
+                        p_FullArray(lngSlot) = "onmouseout='SMcs" & numOps & "(this, ""SM_c" & numOps & """, """")'>"
                     End If
                 Else
-                    p_FullArray(SubPartOps) = ">"
+                    p_FullArray(lngSlot) = ">"
                 End If
-                SubPartOps = SubPartOps + 1
+                lngSlot = lngSlot + 1
 
                 If CBool(p_DataArray(4, i)) = strRange Then
-                    If tString2 = SelectedIndex Then
+                    If lngPosition = SelectedIndex Then
                         If Image_ChildSelected <> "" Then
-                            p_FullArray(SubPartOps) = "<img id=""SM" & numOps & "" & m & "Sub" & m & "I"" src=""" & Image_ChildSelected & """ border=""0"">"
+                            p_FullArray(lngSlot) = "<img id=""SM" & numOps & "" & m & "Sub" & m & "I"" src=""" & Image_ChildSelected & """ border=""0"">"
                         End If
                     Else
 
                         If Image_Child <> "" Then
-                            p_FullArray(SubPartOps) = "<img id=""SM" & numOps & "" & m & "Sub" & m & "I"" src=""" & Image_Child & """ border=""0"">"
+                            p_FullArray(lngSlot) = "<img id=""SM" & numOps & "" & m & "Sub" & m & "I"" src=""" & Image_Child & """ border=""0"">"
                         End If
                     End If
                 End If
 
-                SubPartOps = SubPartOps + 1
-                p_FullArray(SubPartOps) = p_DataArray(1, i)
-                SubPartOps = SubPartOps + 1
-                p_FullArray(SubPartOps) = "</div>"
+                lngSlot = lngSlot + 1
+                p_FullArray(lngSlot) = p_DataArray(1, i)
+                lngSlot = lngSlot + 1
+                p_FullArray(lngSlot) = "</div>"
                 If p_DataArray(2, i) <> "" Then
-                    SubPartOps = SubPartOps + 1
-                    p_FullArray(SubPartOps) = "</a>"
+                    lngSlot = lngSlot + 1
+                    p_FullArray(lngSlot) = "</a>"
                 End If
             End If
-            SubPartOps = SubPartOps + 1
+            lngSlot = lngSlot + 1
         Next i
-        p_FullArray(SubPartOps) = "<div class=""SMEmptyDiv" & numOps & """></div></div></td></tr>"
-        SubPartOps = SubPartOps + 1
+        p_FullArray(lngSlot) = "<div class=""SMEmptyDiv" & numOps & """></div></div></td></tr>"
+        lngSlot = lngSlot + 1
         If p_LastIndex = "show" Then
-            p_FullArray(SubPartOps) = "<tr><td><a href=""http://www.vendor.example""><div style=""border-top:" & Style_Border & "; width:" & Width & "; text-decoration:none; color:6080a0; font:bold 10px verdana; cursor:hand;""><center>FREE version is limited to 5 lines and 4 sublines. Click for more info.</center></div></a></td></tr></table>"
-            SubPartOps = SubPartOps + 1
+            p_FullArray(lngSlot) = "<tr><td><a href=""http://www.vendor.example""><div style=""border-top:" & Style_Border & "; width:" & Width & "; text-decoration:none; color:6080a0; font:bold 10px verdana; cursor:hand;""><center>FREE version is limited to 5 lines and 4 sublines. Click for more info.</center></div></a></td></tr></table>"
+            lngSlot = lngSlot + 1
 
         Else
-            p_FullArray(SubPartOps) = "</table>"
+            p_FullArray(lngSlot) = "</table>"
         End If
         ' The script is built after the loop because it embeds strParentStyleSelected, which the
         ' loop sets. It goes into slot 1, so it still lands between the style sheet in slot 0 and
         ' the table in slot 2.
         p_FullArray(1) = Me.GetScript()
-        SubPartOps = SubPartOps + 1
+        lngSlot = lngSlot + 1
 
-        p_FullArray(SubPartOps) = Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "<!-- obout ASP Slide Menu Component   http://www.vendor.example -->" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10)
+        p_FullArray(lngSlot) = Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "<!-- obout ASP Slide Menu Component   http://www.vendor.example -->" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10)
         HTML = Join(p_FullArray, "")
     End Function
 
