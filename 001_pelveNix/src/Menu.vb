@@ -1,5 +1,5 @@
 Public Class Menu
-    Dim strParentStyleSelected As String
+    Dim strInitiallyOpenSub As String
     Public Width As Integer
     Public SubHeight As Integer
     Public Speed_TimeInterval As Integer
@@ -27,11 +27,11 @@ Public Class Menu
     Dim p_LastElement As Long
     Dim p_CountArray As Long
     Dim p_FullArray() As String
-    Dim numOps As Long
+    Dim numSuffix As Long
     Dim p_LastIndex As String
 
     ''' <summary>
-    ''' Every class name ends in numOps to match the names the markup and script use. Style values
+    ''' Every class name ends in numSuffix to match the names the markup and script use. Style values
     ''' are inserted verbatim, each followed by ";", and the defaults are declaration lists without
     ''' a trailing semicolon. Width is written as a bare number with no unit.
     ''' </summary>
@@ -39,14 +39,14 @@ Public Class Menu
         Dim arr(15) As String
         arr(0) = Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "<!-- obout ASP Slide Menu Component   http://www.vendor.example -->" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10)
         arr(1) = "<style type=text/css>" & Chr(13) & Chr(10) & "<!--" & Chr(13) & Chr(10)
-        arr(2) = ".SM_po" & numOps & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentOver & ";}" & Chr(13) & Chr(10)
-        arr(3) = ".SM_p" & numOps & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_Parent & ";}" & Chr(13) & Chr(10)
-        arr(4) = ".SM_co" & numOps & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildOver & ";}" & Chr(13) & Chr(10)
-        arr(5) = ".SM_c" & numOps & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_Child & ";}" & Chr(13) & Chr(10)
-        arr(6) = ".SM_cb" & numOps & " {" & Style_ChildrenBox & ";}" & Chr(13) & Chr(10)
-        arr(7) = ".SM_ps" & numOps & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentSelected & ";}" & Chr(13) & Chr(10)
-        arr(8) = ".SM_cs" & numOps & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildSelected & ";}" & Chr(13) & Chr(10)
-        arr(9) = ".SMEmptyDiv" & numOps & " {overflow:hidden; width:100%; border-top:" & Style_Border & ";} " & Chr(13) & Chr(10) & "-->" & "</style>"
+        arr(2) = ".SM_po" & numSuffix & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentOver & ";}" & Chr(13) & Chr(10)
+        arr(3) = ".SM_p" & numSuffix & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_Parent & ";}" & Chr(13) & Chr(10)
+        arr(4) = ".SM_co" & numSuffix & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildOver & ";}" & Chr(13) & Chr(10)
+        arr(5) = ".SM_c" & numSuffix & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_Child & ";}" & Chr(13) & Chr(10)
+        arr(6) = ".SM_cb" & numSuffix & " {" & Style_ChildrenBox & ";}" & Chr(13) & Chr(10)
+        arr(7) = ".SM_ps" & numSuffix & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentSelected & ";}" & Chr(13) & Chr(10)
+        arr(8) = ".SM_cs" & numSuffix & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildSelected & ";}" & Chr(13) & Chr(10)
+        arr(9) = ".SMEmptyDiv" & numSuffix & " {overflow:hidden; width:100%; border-top:" & Style_Border & ";} " & Chr(13) & Chr(10) & "-->" & "</style>"
         GetHead = Join(arr, "")
     End Function
 
@@ -105,20 +105,20 @@ Public Class Menu
                 p_FullArray(5) = ">"
             End If
         End If
-        p_FullArray(6) = "<div id=""SM" & numOps & "1"""
+        p_FullArray(6) = "<div id=""SM" & numSuffix & "1"""
 
         If lngPosition = SelectedIndex Then
-            p_FullArray(7) = " class=""SM_ps" & numOps & """ "
+            p_FullArray(7) = " class=""SM_ps" & numSuffix & """ "
         Else
-            p_FullArray(7) = " class=""SM_p" & numOps & """ "
+            p_FullArray(7) = " class=""SM_p" & numSuffix & """ "
             lngParentClassSlot = 7
         End If
         ' Row 3 holds the third argument of AddParent. When it is set, it is passed to SMpoc2 and
         ' used as this box's open height instead of SubHeight.
         If p_DataArray(3, 0) = "" Then
-            p_FullArray(8) = "onclick='SMpoc" & numOps & "(""SM" & numOps & "1Sub"")' "
+            p_FullArray(8) = "onclick='SMpoc" & numSuffix & "(""SM" & numSuffix & "1Sub"")' "
         Else
-            p_FullArray(8) = "onclick='SMpoc2" & numOps & "(""SM" & numOps & "1Sub"", " & p_DataArray(3, 0) & ")' "
+            p_FullArray(8) = "onclick='SMpoc2" & numSuffix & "(""SM" & numSuffix & "1Sub"", " & p_DataArray(3, 0) & ")' "
         End If
 
         If lngPosition <> SelectedIndex Then
@@ -128,8 +128,8 @@ Public Class Menu
             If Style_Parent = Style_ParentOver And Image_Parent = Image_ParentOver Then
                 p_FullArray(9) = ">"
             Else
-                p_FullArray(9) = "onmouseover='SMcs" & numOps & "(this, ""SM_po" & numOps & """, """ & Image_ParentOver & """)' "
-                p_FullArray(10) = "onmouseout='SMcs" & numOps & "(this, ""SM_p" & numOps & """, """ & Image_Parent & """)'>"
+                p_FullArray(9) = "onmouseover='SMcs" & numSuffix & "(this, ""SM_po" & numSuffix & """, """ & Image_ParentOver & """)' "
+                p_FullArray(10) = "onmouseout='SMcs" & numSuffix & "(this, ""SM_p" & numSuffix & """, """ & Image_Parent & """)'>"
             End If
         Else
             p_FullArray(9) = ">"
@@ -139,11 +139,11 @@ Public Class Menu
 
         If lngPosition = SelectedIndex Then
             If Image_ParentSelected <> "" Then
-                p_FullArray(14) = "<img id=""SM" & numOps & "1I"" src=""" & Image_ParentSelected & """ border=""0"">"
+                p_FullArray(14) = "<img id=""SM" & numSuffix & "1I"" src=""" & Image_ParentSelected & """ border=""0"">"
             End If
         Else
             If Image_Parent <> "" Then
-                p_FullArray(14) = "<img id=""SM" & numOps & "1I"" src=""" & Image_Parent & """ border=""0"">"
+                p_FullArray(14) = "<img id=""SM" & numSuffix & "1I"" src=""" & Image_Parent & """ border=""0"">"
             End If
         End If
         p_FullArray(15) = p_DataArray(1, 0) & "</div>"
@@ -151,19 +151,19 @@ Public Class Menu
         If p_DataArray(2, 0) <> "" Then
             p_FullArray(16) = "</a>"
         End If
-        p_FullArray(17) = "<div id=""SM" & numOps & "1Sub"""
-        p_FullArray(18) = " style=""width:" & Width & "; height:0; display:none; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+        p_FullArray(17) = "<div id=""SM" & numSuffix & "1Sub"""
+        p_FullArray(18) = " style=""width:" & Width & "; height:0; display:none; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
 
-        ' A selected parent renders its box open only when it has no link. strParentStyleSelected
+        ' A selected parent renders its box open only when it has no link. strInitiallyOpenSub
         ' tells the script which box starts open.
         If lngPosition = SelectedIndex And p_DataArray(2, 0) = "" Then
             If p_DataArray(3, 0) = "" Then
-                p_FullArray(18) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                p_FullArray(18) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
             Else
-                p_FullArray(18) = " style=""width:" & Width & "; height:" & p_DataArray(3, 0) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                p_FullArray(18) = " style=""width:" & Width & "; height:" & p_DataArray(3, 0) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
             End If
 
-            strParentStyleSelected = "SM" & numOps & "1Sub"
+            strInitiallyOpenSub = "SM" & numSuffix & "1Sub"
         End If
 
         lngSlot = 19
@@ -175,7 +175,7 @@ Public Class Menu
                 lastParentIndex = i
                 ' The two closing divs end the previous parent's SMEmptyDiv and its Sub box, then
                 ' a new table row begins.
-                p_FullArray(lngSlot) = "<div class=""SMEmptyDiv" & numOps & """></div></div></td></tr><tr><td>"
+                p_FullArray(lngSlot) = "<div class=""SMEmptyDiv" & numSuffix & """></div></div></td></tr><tr><td>"
 
                 lngSlot = lngSlot + 1
                 If p_DataArray(2, i) <> "" Then
@@ -207,22 +207,22 @@ Public Class Menu
                 lngParentId = lngSlot
                 ' Later parents use their slot index as the id number, so ids are unique within
                 ' one render; the first parent uses 1.
-                p_FullArray(lngSlot) = "<div id=""SM" & numOps & "" & lngSlot & """"
+                p_FullArray(lngSlot) = "<div id=""SM" & numSuffix & "" & lngSlot & """"
 
                 lngSlot = lngSlot + 1
 
                 If i + 1 = SelectedIndex Then
                     lngParentClassSlot = lngSlot
-                    p_FullArray(lngSlot) = " class=""SM_ps" & numOps & """ "
+                    p_FullArray(lngSlot) = " class=""SM_ps" & numSuffix & """ "
                 Else
                     lngParentClassSlot = lngSlot
-                    p_FullArray(lngSlot) = " class=""SM_p" & numOps & """ "
+                    p_FullArray(lngSlot) = " class=""SM_p" & numSuffix & """ "
                 End If
                 lngSlot = lngSlot + 1
                 If p_DataArray(3, i) = "" Then
-                    p_FullArray(lngSlot) = "onclick='SMpoc" & numOps & "(""SM" & numOps & "" & lngParentId & "Sub"")' "
+                    p_FullArray(lngSlot) = "onclick='SMpoc" & numSuffix & "(""SM" & numSuffix & "" & lngParentId & "Sub"")' "
                 Else
-                    p_FullArray(lngSlot) = "onclick='SMpoc2" & numOps & "(""SM" & numOps & "" & lngParentId & "Sub"", " & p_DataArray(3, i) & ")' "
+                    p_FullArray(lngSlot) = "onclick='SMpoc2" & numSuffix & "(""SM" & numSuffix & "" & lngParentId & "Sub"", " & p_DataArray(3, i) & ")' "
                 End If
 
                 lngSlot = lngSlot + 1
@@ -233,9 +233,9 @@ Public Class Menu
                     If Style_Parent = Style_ParentOver And Image_Parent = Image_ParentOver Then
                         p_FullArray(lngSlot) = ">"
                     Else
-                        p_FullArray(lngSlot) = "onmouseover='SMcs" & numOps & "(this, ""SM_po" & numOps & """, """ & Image_ParentOver & """)' "
+                        p_FullArray(lngSlot) = "onmouseover='SMcs" & numSuffix & "(this, ""SM_po" & numSuffix & """, """ & Image_ParentOver & """)' "
                         lngSlot = lngSlot + 1
-                        p_FullArray(lngSlot) = "onmouseout='SMcs" & numOps & "(this, ""SM_p" & numOps & """, """ & Image_Parent & """)'>"
+                        p_FullArray(lngSlot) = "onmouseout='SMcs" & numSuffix & "(this, ""SM_p" & numSuffix & """, """ & Image_Parent & """)'>"
                     End If
                 Else
                     p_FullArray(lngSlot) = ">"
@@ -246,11 +246,11 @@ Public Class Menu
 
                 If lngPosition = SelectedIndex Then
                     If Image_ParentSelected <> "" Then
-                        p_FullArray(lngSlot) = "<img id=""SM" & numOps & "" & lngParentId & "I"" src=""" & Image_ParentSelected & """ border=""0"">"
+                        p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & "" & lngParentId & "I"" src=""" & Image_ParentSelected & """ border=""0"">"
                     End If
                 Else
                     If Image_Parent <> "" Then
-                        p_FullArray(lngSlot) = "<img id=""SM" & numOps & "" & lngParentId & "I"" src=""" & Image_Parent & """ border=""0"">"
+                        p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & "" & lngParentId & "I"" src=""" & Image_Parent & """ border=""0"">"
                     End If
                 End If
                 lngSlot = lngSlot + 1
@@ -264,23 +264,23 @@ Public Class Menu
                 End If
 
                 lngSlot = lngSlot + 1
-                p_FullArray(lngSlot) = "<div id=""SM" & numOps & "" & lngParentId & "Sub"""
+                p_FullArray(lngSlot) = "<div id=""SM" & numSuffix & "" & lngParentId & "Sub"""
                 lngSlot = lngSlot + 1
 
                 ' This is the slot of the parent's box style, kept so a selected child can rewrite
                 ' it to render open.
                 lngParentBoxSlot = lngSlot
 
-                p_FullArray(lngSlot) = " style=""width:" & Width & "; height:0; display:none; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                p_FullArray(lngSlot) = " style=""width:" & Width & "; height:0; display:none; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
 
                 If lngPosition = SelectedIndex Then
                     If p_DataArray(3, i) = "" Then
-                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
                     Else
-                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & p_DataArray(3, i) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & p_DataArray(3, i) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
                     End If
 
-                    strParentStyleSelected = "SM" & numOps & "" & lngParentId & "Sub"
+                    strInitiallyOpenSub = "SM" & numSuffix & "" & lngParentId & "Sub"
                 End If
             Else
                 m = lngSlot
@@ -312,7 +312,7 @@ Public Class Menu
                 lngSlot = lngSlot + 1
                 ' Child ids contain the slot index m twice. The img id below adds "I" so that SMcs
                 ' can find it.
-                p_FullArray(lngSlot) = "<div id=""SM" & numOps & "" & m & "Sub" & m & """"
+                p_FullArray(lngSlot) = "<div id=""SM" & numSuffix & "" & m & "Sub" & m & """"
                 lngSlot = lngSlot + 1
 
                 ' A selected child reaches back into its parent's slots recorded earlier
@@ -320,8 +320,8 @@ Public Class Menu
                 ' It uses them to restyle that parent as selected, drop its hover handlers and
                 ' render its box open. This happens only when that parent has no link.
                 If lngPosition = SelectedIndex And p_DataArray(2, lastParentIndex) = "" Then
-                    p_FullArray(lngSlot) = " class=""SM_cs" & numOps & """"
-                    p_FullArray(lngParentClassSlot) = " class=""SM_ps" & numOps & """ "
+                    p_FullArray(lngSlot) = " class=""SM_cs" & numSuffix & """"
+                    p_FullArray(lngParentClassSlot) = " class=""SM_ps" & numSuffix & """ "
                     p_FullArray(lngParentHoverSlot) = ">"
                     p_FullArray(lngParentHoverSlot + 1) = ""
                     If Image_ParentSelected <> "" Then
@@ -329,26 +329,26 @@ Public Class Menu
                     End If
 
                     If p_DataArray(3, lastParentIndex) = "" Then
-                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & SubHeight & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
                     Else
-                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & p_DataArray(3, lastParentIndex) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numOps & """>"
+                        p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & p_DataArray(3, lastParentIndex) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
                     End If
-                    strParentStyleSelected = "SM" & numOps & "" & lngParentId & "Sub"
+                    strInitiallyOpenSub = "SM" & numSuffix & "" & lngParentId & "Sub"
                 Else
-                    p_FullArray(lngSlot) = " class=""SM_c" & numOps & """"
+                    p_FullArray(lngSlot) = " class=""SM_c" & numSuffix & """"
                 End If
                 lngSlot = lngSlot + 1
                 If lngPosition <> SelectedIndex Then
                     If Style_Child = Style_ChildOver And Image_Child = Image_ChildOver Then
                         p_FullArray(lngSlot) = ">"
                     ElseIf CBool(p_DataArray(4, i)) = strRange Then
-                        p_FullArray(lngSlot) = " onmouseover='SMcs" & numOps & "(this, ""SM_co" & numOps & """, """ & Image_ChildOver & """)' "
+                        p_FullArray(lngSlot) = " onmouseover='SMcs" & numSuffix & "(this, ""SM_co" & numSuffix & """, """ & Image_ChildOver & """)' "
                         lngSlot = lngSlot + 1
-                        p_FullArray(lngSlot) = "onmouseout='SMcs" & numOps & "(this, ""SM_c" & numOps & """, """ & Image_Child & """)'>"
+                        p_FullArray(lngSlot) = "onmouseout='SMcs" & numSuffix & "(this, ""SM_c" & numSuffix & """, """ & Image_Child & """)'>"
                     Else
-                        p_FullArray(lngSlot) = " onmouseover='SMcs" & numOps & "(this, ""SM_co" & numOps & """, """")' "
+                        p_FullArray(lngSlot) = " onmouseover='SMcs" & numSuffix & "(this, ""SM_co" & numSuffix & """, """")' "
                         lngSlot = lngSlot + 1
-                        p_FullArray(lngSlot) = "onmouseout='SMcs" & numOps & "(this, ""SM_c" & numOps & """, """")'>"
+                        p_FullArray(lngSlot) = "onmouseout='SMcs" & numSuffix & "(this, ""SM_c" & numSuffix & """, """")'>"
                     End If
                 Else
                     p_FullArray(lngSlot) = ">"
@@ -358,12 +358,12 @@ Public Class Menu
                 If CBool(p_DataArray(4, i)) = strRange Then
                     If lngPosition = SelectedIndex Then
                         If Image_ChildSelected <> "" Then
-                            p_FullArray(lngSlot) = "<img id=""SM" & numOps & "" & m & "Sub" & m & "I"" src=""" & Image_ChildSelected & """ border=""0"">"
+                            p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & "" & m & "Sub" & m & "I"" src=""" & Image_ChildSelected & """ border=""0"">"
                         End If
                     Else
 
                         If Image_Child <> "" Then
-                            p_FullArray(lngSlot) = "<img id=""SM" & numOps & "" & m & "Sub" & m & "I"" src=""" & Image_Child & """ border=""0"">"
+                            p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & "" & m & "Sub" & m & "I"" src=""" & Image_Child & """ border=""0"">"
                         End If
                     End If
                 End If
@@ -379,7 +379,7 @@ Public Class Menu
             End If
             lngSlot = lngSlot + 1
         Next i
-        p_FullArray(lngSlot) = "<div class=""SMEmptyDiv" & numOps & """></div></div></td></tr>"
+        p_FullArray(lngSlot) = "<div class=""SMEmptyDiv" & numSuffix & """></div></div></td></tr>"
         lngSlot = lngSlot + 1
         If p_LastIndex = "show" Then
             p_FullArray(lngSlot) = "<tr><td><a href=""http://www.vendor.example""><div style=""border-top:" & Style_Border & "; width:" & Width & "; text-decoration:none; color:6080a0; font:bold 10px verdana; cursor:hand;""><center>FREE version is limited to 5 lines and 4 sublines. Click for more info.</center></div></a></td></tr></table>"
@@ -388,7 +388,7 @@ Public Class Menu
         Else
             p_FullArray(lngSlot) = "</table>"
         End If
-        ' The script is built after the loop because it embeds strParentStyleSelected, which the
+        ' The script is built after the loop because it embeds strInitiallyOpenSub, which the
         ' loop sets. It goes into slot 1, so it still lands between the style sheet in slot 0 and
         ' the table in slot 2.
         p_FullArray(1) = Me.GetScript()
@@ -447,7 +447,7 @@ Public Class Menu
     Public Sub New()
         ReDim Me.p_DataArray(3, 10)
         p_LastIndex = ""
-        strParentStyleSelected = ""
+        strInitiallyOpenSub = ""
         SubHeight = 100
         ' These are the timer interval in milliseconds and the pixels moved per tick. With
         ' SubHeight 100 and a step of 5, a box opens in 20 ticks.
@@ -477,11 +477,11 @@ Public Class Menu
 
         ' A random four-digit suffix keeps the names of two menus on one page apart; the fixed
         ' width keeps SMpoc2 of one menu from meeting SMpoc of another.
-        numOps = Int(Rnd() * 9000) + 1000
+        numSuffix = Int(Rnd() * 9000) + 1000
     End Sub
 
     ''' <summary>
-    ''' Builds the client script; every variable and function name carries the numOps suffix. Pieces
+    ''' Builds the client script; every variable and function name ends in numSuffix. Pieces
     ''' are joined with no line breaks, so everything after the opening comment marker is a single
     ''' line. Each statement must therefore end with a semicolon or brace, and a // comment would
     ''' swallow the rest of the script.
@@ -491,135 +491,135 @@ Public Class Menu
 
         arr(1) = "<SCRIPT ID=clientEventHandlersJS LANGUAGE=javascript>"
         arr(2) = "<!--" & Chr(13) & Chr(10)
-        arr(3) = " var SMinitiallyOpenSub" & numOps & " = """ & strParentStyleSelected & """;"
-        arr(4) = " var SMheightToOpen" & numOps & " = " & SubHeight & ";"
-        arr(5) = " var SMspeed" & numOps & " = " & Speed_TimeInterval & ";"
-        arr(6) = " var SMstep" & numOps & " = " & Speed_Step & ";"
+        arr(3) = " var SMinitiallyOpenSub" & numSuffix & " = """ & strInitiallyOpenSub & """;"
+        arr(4) = " var SMheightToOpen" & numSuffix & " = " & SubHeight & ";"
+        arr(5) = " var SMspeed" & numSuffix & " = " & Speed_TimeInterval & ";"
+        arr(6) = " var SMstep" & numSuffix & " = " & Speed_Step & ";"
         ' CStr of a Boolean gives "True" or "False", and LCase turns it into a script literal.
-        arr(7) = " var SMableToCloseSub" & numOps & " = " & LCase(CStr(CanClose)) & ";"
-        arr(8) = " var SMobjOpen" & numOps & " = null;"
-        arr(9) = " var SMobj" & numOps & " = null;"
-        arr(10) = " var SMtimer" & numOps & " = null;"
-        arr(11) = " var SMopening" & numOps & " = false;"
-        arr(12) = " var SMisWorking" & numOps & " = false;"
-        arr(13) = " var SMtmpNeedOpen" & numOps & " = 0;"
-        arr(14) = " var SMtmpNeedClose" & numOps & " = 0;"
-        arr(15) = " var SMToOpen" & numOps & " = -1;"
-        arr(24) = " function SMpoc" & numOps & "(SMsubName) {"
-        arr(25) = " SMToOpen" & numOps & " = parseInt(SMheightToOpen" & numOps & ");"
-        arr(26) = " if(SMisWorking" & numOps & " == false) {"
-        arr(27) = " SMobj" & numOps & " = document.getElementById(SMsubName);"
+        arr(7) = " var SMableToCloseSub" & numSuffix & " = " & LCase(CStr(CanClose)) & ";"
+        arr(8) = " var SMobjOpen" & numSuffix & " = null;"
+        arr(9) = " var SMobj" & numSuffix & " = null;"
+        arr(10) = " var SMtimer" & numSuffix & " = null;"
+        arr(11) = " var SMopening" & numSuffix & " = false;"
+        arr(12) = " var SMisWorking" & numSuffix & " = false;"
+        arr(13) = " var SMtmpNeedOpen" & numSuffix & " = 0;"
+        arr(14) = " var SMtmpNeedClose" & numSuffix & " = 0;"
+        arr(15) = " var SMToOpen" & numSuffix & " = -1;"
+        arr(24) = " function SMpoc" & numSuffix & "(SMsubName) {"
+        arr(25) = " SMToOpen" & numSuffix & " = parseInt(SMheightToOpen" & numSuffix & ");"
+        arr(26) = " if(SMisWorking" & numSuffix & " == false) {"
+        arr(27) = " SMobj" & numSuffix & " = document.getElementById(SMsubName);"
         ' The box the server rendered open is taken as the open box on the first click only, and
         ' the name is then cleared. parseInt of its height works because the server writes an
         ' explicit height into that box's style.
-        arr(28) = " if(SMinitiallyOpenSub" & numOps & " != """") {"
-        arr(29) = " SMobjOpen" & numOps & " = document.getElementById(SMinitiallyOpenSub" & numOps & ");"
-        arr(30) = " SMinitiallyOpenSub" & numOps & " = """";"
+        arr(28) = " if(SMinitiallyOpenSub" & numSuffix & " != """") {"
+        arr(29) = " SMobjOpen" & numSuffix & " = document.getElementById(SMinitiallyOpenSub" & numSuffix & ");"
+        arr(30) = " SMinitiallyOpenSub" & numSuffix & " = """";"
         arr(31) = " }"
-        arr(32) = " if(SMobjOpen" & numOps & " != null) {"
-        arr(33) = " SMtmpNeedClose" & numOps & " = parseInt(SMobjOpen" & numOps & ".style.height);"
+        arr(32) = " if(SMobjOpen" & numSuffix & " != null) {"
+        arr(33) = " SMtmpNeedClose" & numSuffix & " = parseInt(SMobjOpen" & numSuffix & ".style.height);"
         arr(34) = " }"
-        arr(35) = " SMtimer" & numOps & " = window.setInterval(""SMda" & numOps & "()"", SMspeed" & numOps & ");"
+        arr(35) = " SMtimer" & numSuffix & " = window.setInterval(""SMda" & numSuffix & "()"", SMspeed" & numSuffix & ");"
         arr(36) = " }"
         arr(37) = " }"
-        arr(38) = " function SMpoc2" & numOps & "(SMsubName, toOpen) {"
-        arr(39) = " SMToOpen" & numOps & " = parseInt(toOpen);"
-        arr(40) = " if(SMisWorking" & numOps & " == false) {"
-        arr(41) = " SMobj" & numOps & " = document.getElementById(SMsubName);"
-        arr(42) = " if(SMinitiallyOpenSub" & numOps & " != """") {"
-        arr(43) = " SMobjOpen" & numOps & " = document.getElementById(SMinitiallyOpenSub" & numOps & ");"
-        arr(44) = " SMinitiallyOpenSub" & numOps & " = """";"
+        arr(38) = " function SMpoc2" & numSuffix & "(SMsubName, toOpen) {"
+        arr(39) = " SMToOpen" & numSuffix & " = parseInt(toOpen);"
+        arr(40) = " if(SMisWorking" & numSuffix & " == false) {"
+        arr(41) = " SMobj" & numSuffix & " = document.getElementById(SMsubName);"
+        arr(42) = " if(SMinitiallyOpenSub" & numSuffix & " != """") {"
+        arr(43) = " SMobjOpen" & numSuffix & " = document.getElementById(SMinitiallyOpenSub" & numSuffix & ");"
+        arr(44) = " SMinitiallyOpenSub" & numSuffix & " = """";"
         arr(45) = " }"
-        arr(46) = " if(SMobjOpen" & numOps & " != null) {"
-        arr(47) = " SMtmpNeedClose" & numOps & " = parseInt(SMobjOpen" & numOps & ".style.height);"
+        arr(46) = " if(SMobjOpen" & numSuffix & " != null) {"
+        arr(47) = " SMtmpNeedClose" & numSuffix & " = parseInt(SMobjOpen" & numSuffix & ".style.height);"
         arr(48) = " }"
-        arr(49) = " SMtimer" & numOps & " = window.setInterval(""SMda" & numOps & "()"", SMspeed" & numOps & ");"
+        arr(49) = " SMtimer" & numSuffix & " = window.setInterval(""SMda" & numSuffix & "()"", SMspeed" & numSuffix & ");"
         arr(50) = " }"
         arr(51) = " }"
         ' Runs on each tick. With nothing open it only opens. If the clicked box is already open,
         ' it closes it when CanClose is true and otherwise just stops the timer. In any other case
         ' it opens the new box and closes the old one in the same ticks.
-        arr(52) = " function SMda" & numOps & "() {"
-        arr(53) = " if(SMobjOpen" & numOps & " == null) {"
-        arr(54) = " SMoo" & numOps & "();"
+        arr(52) = " function SMda" & numSuffix & "() {"
+        arr(53) = " if(SMobjOpen" & numSuffix & " == null) {"
+        arr(54) = " SMoo" & numSuffix & "();"
         arr(55) = " }"
-        arr(56) = " else if(SMobjOpen" & numOps & " == SMobj" & numOps & ") {"
-        arr(57) = " if(SMableToCloseSub" & numOps & " == true) {"
-        arr(58) = " SMco" & numOps & "();"
+        arr(56) = " else if(SMobjOpen" & numSuffix & " == SMobj" & numSuffix & ") {"
+        arr(57) = " if(SMableToCloseSub" & numSuffix & " == true) {"
+        arr(58) = " SMco" & numSuffix & "();"
         arr(59) = " }"
         arr(60) = " else {"
-        arr(61) = " window.clearInterval(SMtimer" & numOps & "); }"
+        arr(61) = " window.clearInterval(SMtimer" & numSuffix & "); }"
         arr(62) = " }"
         arr(63) = " else {"
-        arr(64) = " SMoo2" & numOps & "(); }"
+        arr(64) = " SMoo2" & numSuffix & "(); }"
         arr(65) = " }"
         ' Grows by SMstep while that stays within the target, then snaps to the target. For a
         ' target of 100 and a step of 30: 30, 60, 90, then 100.
-        arr(67) = " function SMoo" & numOps & "() {"
-        arr(68) = " SMisWorking" & numOps & " = true;"
-        arr(69) = " if(SMToOpen" & numOps & " > 0) {"
-        arr(70) = " SMobj" & numOps & ".style.display = ""block""; }"
-        arr(71) = " if(SMtmpNeedOpen" & numOps & " + SMstep" & numOps & " <= SMToOpen" & numOps & ") {"
-        arr(72) = " SMobj" & numOps & ".style.height = SMtmpNeedOpen" & numOps & " + SMstep" & numOps & ";"
-        arr(73) = " SMtmpNeedOpen" & numOps & " = SMtmpNeedOpen" & numOps & " + SMstep" & numOps & "; }"
+        arr(67) = " function SMoo" & numSuffix & "() {"
+        arr(68) = " SMisWorking" & numSuffix & " = true;"
+        arr(69) = " if(SMToOpen" & numSuffix & " > 0) {"
+        arr(70) = " SMobj" & numSuffix & ".style.display = ""block""; }"
+        arr(71) = " if(SMtmpNeedOpen" & numSuffix & " + SMstep" & numSuffix & " <= SMToOpen" & numSuffix & ") {"
+        arr(72) = " SMobj" & numSuffix & ".style.height = SMtmpNeedOpen" & numSuffix & " + SMstep" & numSuffix & ";"
+        arr(73) = " SMtmpNeedOpen" & numSuffix & " = SMtmpNeedOpen" & numSuffix & " + SMstep" & numSuffix & "; }"
         arr(74) = " else {"
-        arr(75) = " window.clearInterval(SMtimer" & numOps & ");"
-        arr(76) = " SMobj" & numOps & ".style.height = SMToOpen" & numOps & ";"
-        arr(77) = " SMobjOpen" & numOps & " = SMobj" & numOps & ";"
-        arr(78) = " SMtmpNeedOpen" & numOps & " = 0;"
-        arr(79) = " SMisWorking" & numOps & " = false;"
-        arr(80) = " SMToOpen" & numOps & " = -1;"
+        arr(75) = " window.clearInterval(SMtimer" & numSuffix & ");"
+        arr(76) = " SMobj" & numSuffix & ".style.height = SMToOpen" & numSuffix & ";"
+        arr(77) = " SMobjOpen" & numSuffix & " = SMobj" & numSuffix & ";"
+        arr(78) = " SMtmpNeedOpen" & numSuffix & " = 0;"
+        arr(79) = " SMisWorking" & numSuffix & " = false;"
+        arr(80) = " SMToOpen" & numSuffix & " = -1;"
         arr(81) = " }"
         arr(82) = " }"
-        arr(90) = " function SMco" & numOps & "() {"
-        arr(91) = " SMisWorking" & numOps & " = true;"
+        arr(90) = " function SMco" & numSuffix & "() {"
+        arr(91) = " SMisWorking" & numSuffix & " = true;"
         ' Closing stops once one more step would leave less than a step; the box is then hidden
         ' and its height set to 1.
-        arr(93) = " if(SMtmpNeedClose" & numOps & " - SMstep" & numOps & " < SMstep" & numOps & ") {"
-        arr(94) = " window.clearInterval(SMtimer" & numOps & ");"
-        arr(95) = " SMobjOpen" & numOps & ".style.display = ""none"";"
-        arr(96) = " SMobjOpen" & numOps & ".style.height = 1;"
-        arr(97) = " SMobjOpen" & numOps & " = null;"
-        arr(98) = " SMisWorking" & numOps & " = false;"
-        arr(99) = " SMtmpNeedClose" & numOps & " = 0;"
+        arr(93) = " if(SMtmpNeedClose" & numSuffix & " - SMstep" & numSuffix & " < SMstep" & numSuffix & ") {"
+        arr(94) = " window.clearInterval(SMtimer" & numSuffix & ");"
+        arr(95) = " SMobjOpen" & numSuffix & ".style.display = ""none"";"
+        arr(96) = " SMobjOpen" & numSuffix & ".style.height = 1;"
+        arr(97) = " SMobjOpen" & numSuffix & " = null;"
+        arr(98) = " SMisWorking" & numSuffix & " = false;"
+        arr(99) = " SMtmpNeedClose" & numSuffix & " = 0;"
         arr(100) = " }"
         arr(101) = " else {"
-        arr(102) = " SMobjOpen" & numOps & ".style.height = SMtmpNeedClose" & numOps & " - SMstep" & numOps & "; }"
-        arr(103) = " SMtmpNeedClose" & numOps & " = SMtmpNeedClose" & numOps & " - SMstep" & numOps & ";"
+        arr(102) = " SMobjOpen" & numSuffix & ".style.height = SMtmpNeedClose" & numSuffix & " - SMstep" & numSuffix & "; }"
+        arr(103) = " SMtmpNeedClose" & numSuffix & " = SMtmpNeedClose" & numSuffix & " - SMstep" & numSuffix & ";"
         arr(104) = " }"
-        arr(113) = " function SMoo2" & numOps & "() {"
-        arr(114) = " SMisWorking" & numOps & " = true;"
-        arr(115) = " if(SMToOpen" & numOps & " > 0) {"
-        arr(116) = " SMobj" & numOps & ".style.display = ""block""; }"
-        arr(118) = " if(SMtmpNeedOpen" & numOps & " + SMstep" & numOps & " <= SMToOpen" & numOps & ") {"
-        arr(119) = " SMobj" & numOps & ".style.height = SMtmpNeedOpen" & numOps & " + SMstep" & numOps & ";"
-        arr(120) = " SMtmpNeedOpen" & numOps & " = SMtmpNeedOpen" & numOps & " + SMstep" & numOps & ";"
+        arr(113) = " function SMoo2" & numSuffix & "() {"
+        arr(114) = " SMisWorking" & numSuffix & " = true;"
+        arr(115) = " if(SMToOpen" & numSuffix & " > 0) {"
+        arr(116) = " SMobj" & numSuffix & ".style.display = ""block""; }"
+        arr(118) = " if(SMtmpNeedOpen" & numSuffix & " + SMstep" & numSuffix & " <= SMToOpen" & numSuffix & ") {"
+        arr(119) = " SMobj" & numSuffix & ".style.height = SMtmpNeedOpen" & numSuffix & " + SMstep" & numSuffix & ";"
+        arr(120) = " SMtmpNeedOpen" & numSuffix & " = SMtmpNeedOpen" & numSuffix & " + SMstep" & numSuffix & ";"
         arr(121) = " }"
         ' The old box shrinks while it stays at least 1 pixel high. The timer stops only when both
         ' the opening and the closing have run out.
-        arr(122) = " if(SMtmpNeedClose" & numOps & " - SMstep" & numOps & " >= 1) {"
-        arr(123) = " SMobjOpen" & numOps & ".style.height = SMtmpNeedClose" & numOps & " - SMstep" & numOps & ";"
-        arr(124) = " SMtmpNeedClose" & numOps & " = SMtmpNeedClose" & numOps & " - SMstep" & numOps & ";"
+        arr(122) = " if(SMtmpNeedClose" & numSuffix & " - SMstep" & numSuffix & " >= 1) {"
+        arr(123) = " SMobjOpen" & numSuffix & ".style.height = SMtmpNeedClose" & numSuffix & " - SMstep" & numSuffix & ";"
+        arr(124) = " SMtmpNeedClose" & numSuffix & " = SMtmpNeedClose" & numSuffix & " - SMstep" & numSuffix & ";"
         arr(125) = " }"
         arr(126) = " else {"
-        arr(127) = " SMobjOpen" & numOps & ".style.display = ""none"";"
-        arr(128) = " if(SMtmpNeedOpen" & numOps & " + SMstep" & numOps & " > SMToOpen" & numOps & " && SMtmpNeedClose" & numOps & " - SMstep" & numOps & " < 1) {"
-        arr(129) = " window.clearInterval(SMtimer" & numOps & ");"
-        arr(130) = " SMobj" & numOps & ".style.height = SMToOpen" & numOps & ";"
-        arr(131) = " SMobjOpen" & numOps & ".style.display = ""none"";"
-        arr(132) = " SMobjOpen" & numOps & ".style.height = 1;"
-        arr(133) = " SMobjOpen" & numOps & " = null;"
-        arr(134) = " SMobjOpen" & numOps & " = SMobj" & numOps & ";"
-        arr(135) = " SMtmpNeedOpen" & numOps & " = 0;"
-        arr(136) = " SMtmpNeedClose" & numOps & " = 0;"
-        arr(137) = " SMisWorking" & numOps & " = false;"
-        arr(138) = " SMToClose" & numOps & " = -1;"
+        arr(127) = " SMobjOpen" & numSuffix & ".style.display = ""none"";"
+        arr(128) = " if(SMtmpNeedOpen" & numSuffix & " + SMstep" & numSuffix & " > SMToOpen" & numSuffix & " && SMtmpNeedClose" & numSuffix & " - SMstep" & numSuffix & " < 1) {"
+        arr(129) = " window.clearInterval(SMtimer" & numSuffix & ");"
+        arr(130) = " SMobj" & numSuffix & ".style.height = SMToOpen" & numSuffix & ";"
+        arr(131) = " SMobjOpen" & numSuffix & ".style.display = ""none"";"
+        arr(132) = " SMobjOpen" & numSuffix & ".style.height = 1;"
+        arr(133) = " SMobjOpen" & numSuffix & " = null;"
+        arr(134) = " SMobjOpen" & numSuffix & " = SMobj" & numSuffix & ";"
+        arr(135) = " SMtmpNeedOpen" & numSuffix & " = 0;"
+        arr(136) = " SMtmpNeedClose" & numSuffix & " = 0;"
+        arr(137) = " SMisWorking" & numSuffix & " = false;"
+        arr(138) = " SMToClose" & numSuffix & " = -1;"
         arr(139) = " }"
         arr(140) = " }"
         arr(141) = " }"
         ' An empty style or image argument leaves that part unchanged. The image is found by the
         ' element's id plus "I", so every img id must be its div id with "I" appended.
-        arr(142) = " function SMcs" & numOps & "(SMobj, SMstyle, SMimage) {" & " if(SMstyle != """") {" & " SMobj.className = SMstyle; }" & " if(SMimage != """") {" & " (document.getElementById(SMobj.id + ""I"")).src = SMimage; " & " }" & " }"
+        arr(142) = " function SMcs" & numSuffix & "(SMobj, SMstyle, SMimage) {" & " if(SMstyle != """") {" & " SMobj.className = SMstyle; }" & " if(SMimage != """") {" & " (document.getElementById(SMobj.id + ""I"")).src = SMimage; " & " }" & " }"
         arr(144) = "//-->"
         arr(145) = "</SCRIPT>"
 
