@@ -22,7 +22,6 @@ Public Class Menu
     Public Image_Child As String
     Public Image_ChildOver As String
     Public Image_ChildSelected As String
-    Dim strInitialStyle As String
     Private p_DataArray As String(,)
     Dim p_LastElement As Long
     Dim p_CountArray As Long
@@ -37,16 +36,16 @@ Public Class Menu
     ''' </summary>
     Private Function GetHead() As String
         Dim arr(15) As String
-        arr(0) = Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "<!-- obout ASP Slide Menu Component   http://www.vendor.example -->" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10)
-        arr(1) = "<style type=text/css>" & Chr(13) & Chr(10) & "<!--" & Chr(13) & Chr(10)
-        arr(2) = ".SM_po" & numSuffix & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentOver & ";}" & Chr(13) & Chr(10)
-        arr(3) = ".SM_p" & numSuffix & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_Parent & ";}" & Chr(13) & Chr(10)
-        arr(4) = ".SM_co" & numSuffix & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildOver & ";}" & Chr(13) & Chr(10)
-        arr(5) = ".SM_c" & numSuffix & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_Child & ";}" & Chr(13) & Chr(10)
-        arr(6) = ".SM_cb" & numSuffix & " {" & Style_ChildrenBox & ";}" & Chr(13) & Chr(10)
-        arr(7) = ".SM_ps" & numSuffix & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentSelected & ";}" & Chr(13) & Chr(10)
-        arr(8) = ".SM_cs" & numSuffix & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildSelected & ";}" & Chr(13) & Chr(10)
-        arr(9) = ".SMEmptyDiv" & numSuffix & " {overflow:hidden; width:100%; border-top:" & Style_Border & ";} " & Chr(13) & Chr(10) & "-->" & "</style>"
+        arr(0) = vbCrLf & vbCrLf & vbCrLf & vbCrLf & "<!-- obout ASP Slide Menu Component   http://www.vendor.example -->" & vbCrLf & vbCrLf & vbCrLf & vbCrLf
+        arr(1) = "<style type=text/css>" & vbCrLf & "<!--" & vbCrLf
+        arr(2) = ".SM_po" & numSuffix & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentOver & ";}" & vbCrLf
+        arr(3) = ".SM_p" & numSuffix & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_Parent & ";}" & vbCrLf
+        arr(4) = ".SM_co" & numSuffix & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildOver & ";}" & vbCrLf
+        arr(5) = ".SM_c" & numSuffix & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_Child & ";}" & vbCrLf
+        arr(6) = ".SM_cb" & numSuffix & " {" & Style_ChildrenBox & ";}" & vbCrLf
+        arr(7) = ".SM_ps" & numSuffix & " {width:" & Width & "; position:relative; top:0;border-top:" & Style_Border & "; " & Style_ParentSelected & ";}" & vbCrLf
+        arr(8) = ".SM_cs" & numSuffix & " {width:" & Width & "; border-top:" & Style_Border & "; " & Style_ChildSelected & ";}" & vbCrLf
+        arr(9) = ".SMEmptyDiv" & numSuffix & " {overflow:hidden; width:100%; border-top:" & Style_Border & ";} " & vbCrLf & "-->" & "</style>"
         GetHead = Join(arr, "")
     End Function
 
@@ -59,13 +58,9 @@ Public Class Menu
     Public Function HTML() As String
         Dim i, m, lngParentId, lngPosition As Long
         Dim lngParentBoxSlot As Long
-        Dim tInit As Long
-        Dim strRange As Boolean
-        strRange = True
         lngParentBoxSlot = 18
         lngPosition = 1
         Dim lastParentIndex As Long = 0
-        tInit = 1
         Dim lngParentClassSlot As Long
         lngParentClassSlot = 0
         Dim lngParentHoverSlot As Long
@@ -87,7 +82,7 @@ Public Class Menu
             ' The closing quote of href is left to the next slot so that "?sm=" or "&sm=" can be
             ' appended inside it.
             p_FullArray(3) = "<a href=""" & p_DataArray(2, 0) & ""
-            If AutoIndex = strRange Then
+            If AutoIndex Then
                 ' "page.aspx" becomes "page.aspx?sm=1", while "page.aspx?a=1" becomes
                 ' "page.aspx?a=1&sm=1".
                 If InStr(1, p_DataArray(2, 0), "?") = 0 Then
@@ -171,7 +166,6 @@ Public Class Menu
         For i = 1 To p_LastElement - 1
             If p_DataArray(0, i) = "1" Then
                 lngPosition = lngPosition + 1
-                tInit = tInit + 1
                 lastParentIndex = i
                 ' The two closing divs end the previous parent's SMEmptyDiv and its Sub box, then
                 ' a new table row begins.
@@ -183,7 +177,7 @@ Public Class Menu
 
                     lngSlot = lngSlot + 1
 
-                    If AutoIndex = strRange Then
+                    If AutoIndex Then
                         If InStr(1, p_DataArray(2, i), "?") = 0 Then
                             ' Parents carry their 1-based position; inside the loop lngPosition
                             ' always equals i + 1.
@@ -207,7 +201,7 @@ Public Class Menu
                 lngParentId = lngSlot
                 ' Later parents use their slot index as the id number, so ids are unique within
                 ' one render; the first parent uses 1.
-                p_FullArray(lngSlot) = "<div id=""SM" & numSuffix & "" & lngSlot & """"
+                p_FullArray(lngSlot) = "<div id=""SM" & numSuffix & lngSlot & """"
 
                 lngSlot = lngSlot + 1
 
@@ -220,9 +214,9 @@ Public Class Menu
                 End If
                 lngSlot = lngSlot + 1
                 If p_DataArray(3, i) = "" Then
-                    p_FullArray(lngSlot) = "onclick='SMpoc" & numSuffix & "(""SM" & numSuffix & "" & lngParentId & "Sub"")' "
+                    p_FullArray(lngSlot) = "onclick='SMpoc" & numSuffix & "(""SM" & numSuffix & lngParentId & "Sub"")' "
                 Else
-                    p_FullArray(lngSlot) = "onclick='SMpoc2" & numSuffix & "(""SM" & numSuffix & "" & lngParentId & "Sub"", " & p_DataArray(3, i) & ")' "
+                    p_FullArray(lngSlot) = "onclick='SMpoc2" & numSuffix & "(""SM" & numSuffix & lngParentId & "Sub"", " & p_DataArray(3, i) & ")' "
                 End If
 
                 lngSlot = lngSlot + 1
@@ -246,11 +240,11 @@ Public Class Menu
 
                 If lngPosition = SelectedIndex Then
                     If Image_ParentSelected <> "" Then
-                        p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & "" & lngParentId & "I"" src=""" & Image_ParentSelected & """ border=""0"">"
+                        p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & lngParentId & "I"" src=""" & Image_ParentSelected & """ border=""0"">"
                     End If
                 Else
                     If Image_Parent <> "" Then
-                        p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & "" & lngParentId & "I"" src=""" & Image_Parent & """ border=""0"">"
+                        p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & lngParentId & "I"" src=""" & Image_Parent & """ border=""0"">"
                     End If
                 End If
                 lngSlot = lngSlot + 1
@@ -264,7 +258,7 @@ Public Class Menu
                 End If
 
                 lngSlot = lngSlot + 1
-                p_FullArray(lngSlot) = "<div id=""SM" & numSuffix & "" & lngParentId & "Sub"""
+                p_FullArray(lngSlot) = "<div id=""SM" & numSuffix & lngParentId & "Sub"""
                 lngSlot = lngSlot + 1
 
                 ' This is the slot of the parent's box style, kept so a selected child can rewrite
@@ -280,18 +274,17 @@ Public Class Menu
                         p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & p_DataArray(3, i) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
                     End If
 
-                    strInitiallyOpenSub = "SM" & numSuffix & "" & lngParentId & "Sub"
+                    strInitiallyOpenSub = "SM" & numSuffix & lngParentId & "Sub"
                 End If
             Else
                 m = lngSlot
                 lngPosition = lngPosition + 1
 
                 If p_DataArray(2, i) <> "" Then
-                    tInit = tInit + 1
                     p_FullArray(lngSlot) = "<a href=""" & p_DataArray(2, i) & ""
 
                     lngSlot = lngSlot + 1
-                    If AutoIndex = strRange Then
+                    If AutoIndex Then
                         If InStr(1, p_DataArray(2, i), "?") = 0 Then
                             p_FullArray(lngSlot) = "?sm=" & lngPosition & """"
                         Else
@@ -312,7 +305,7 @@ Public Class Menu
                 lngSlot = lngSlot + 1
                 ' Child ids contain the slot index m twice. The img id below adds "I" so that SMcs
                 ' can find it.
-                p_FullArray(lngSlot) = "<div id=""SM" & numSuffix & "" & m & "Sub" & m & """"
+                p_FullArray(lngSlot) = "<div id=""SM" & numSuffix & m & "Sub" & m & """"
                 lngSlot = lngSlot + 1
 
                 ' A selected child reaches back into its parent's slots recorded earlier
@@ -333,7 +326,7 @@ Public Class Menu
                     Else
                         p_FullArray(lngParentBoxSlot) = " style=""width:" & Width & "; height:" & p_DataArray(3, lastParentIndex) & "; display:block; position:relative; top:0; overflow:hidden;"" class=""SM_cb" & numSuffix & """>"
                     End If
-                    strInitiallyOpenSub = "SM" & numSuffix & "" & lngParentId & "Sub"
+                    strInitiallyOpenSub = "SM" & numSuffix & lngParentId & "Sub"
                 Else
                     p_FullArray(lngSlot) = " class=""SM_c" & numSuffix & """"
                 End If
@@ -341,7 +334,7 @@ Public Class Menu
                 If lngPosition <> SelectedIndex Then
                     If Style_Child = Style_ChildOver And Image_Child = Image_ChildOver Then
                         p_FullArray(lngSlot) = ">"
-                    ElseIf CBool(p_DataArray(4, i)) = strRange Then
+                    ElseIf CBool(p_DataArray(4, i)) Then
                         p_FullArray(lngSlot) = " onmouseover='SMcs" & numSuffix & "(this, ""SM_co" & numSuffix & """, """ & Image_ChildOver & """)' "
                         lngSlot = lngSlot + 1
                         p_FullArray(lngSlot) = "onmouseout='SMcs" & numSuffix & "(this, ""SM_c" & numSuffix & """, """ & Image_Child & """)'>"
@@ -355,15 +348,15 @@ Public Class Menu
                 End If
                 lngSlot = lngSlot + 1
 
-                If CBool(p_DataArray(4, i)) = strRange Then
+                If CBool(p_DataArray(4, i)) Then
                     If lngPosition = SelectedIndex Then
                         If Image_ChildSelected <> "" Then
-                            p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & "" & m & "Sub" & m & "I"" src=""" & Image_ChildSelected & """ border=""0"">"
+                            p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & m & "Sub" & m & "I"" src=""" & Image_ChildSelected & """ border=""0"">"
                         End If
                     Else
 
                         If Image_Child <> "" Then
-                            p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & "" & m & "Sub" & m & "I"" src=""" & Image_Child & """ border=""0"">"
+                            p_FullArray(lngSlot) = "<img id=""SM" & numSuffix & m & "Sub" & m & "I"" src=""" & Image_Child & """ border=""0"">"
                         End If
                     End If
                 End If
@@ -394,7 +387,7 @@ Public Class Menu
         p_FullArray(1) = Me.GetScript()
         lngSlot = lngSlot + 1
 
-        p_FullArray(lngSlot) = Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "<!-- obout ASP Slide Menu Component   http://www.vendor.example -->" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10)
+        p_FullArray(lngSlot) = vbCrLf & vbCrLf & vbCrLf & vbCrLf & "<!-- obout ASP Slide Menu Component   http://www.vendor.example -->" & vbCrLf & vbCrLf & vbCrLf & vbCrLf
         HTML = Join(p_FullArray, "")
     End Function
 
@@ -413,7 +406,7 @@ Public Class Menu
         End If
         ' Rows hold: 0 the kind ("1" parent, "2" child), 1 the label, 2 the link, 3 a parent's
         ' open height or "", and 4 "" for parents or "True" for children.
-        p_DataArray(0, p_LastElement) = CStr(1)
+        p_DataArray(0, p_LastElement) = "1"
         p_DataArray(1, p_LastElement) = CStr(Label_Par)
         If IsDBNull(Link) Then
             p_DataArray(2, p_LastElement) = ""
@@ -432,7 +425,7 @@ Public Class Menu
             ReDim Preserve p_DataArray(5, p_CountArray + 10)
             p_CountArray = p_CountArray + 10
         End If
-        p_DataArray(0, p_LastElement) = CStr(2)
+        p_DataArray(0, p_LastElement) = "2"
         p_DataArray(1, p_LastElement) = CStr(Label_Par)
         If IsDBNull(Link) Then
             p_DataArray(2, p_LastElement) = ""
@@ -440,7 +433,7 @@ Public Class Menu
             p_DataArray(2, p_LastElement) = CStr(Link)
         End If
         p_DataArray(3, p_LastElement) = ""
-        p_DataArray(4, p_LastElement) = CStr(True)
+        p_DataArray(4, p_LastElement) = "True"
         p_LastElement = p_LastElement + 1
     End Sub
 
@@ -490,7 +483,7 @@ Public Class Menu
         Dim arr(155) As String
 
         arr(1) = "<SCRIPT ID=clientEventHandlersJS LANGUAGE=javascript>"
-        arr(2) = "<!--" & Chr(13) & Chr(10)
+        arr(2) = "<!--" & vbCrLf
         arr(3) = " var SMinitiallyOpenSub" & numSuffix & " = """ & strInitiallyOpenSub & """;"
         arr(4) = " var SMheightToOpen" & numSuffix & " = " & SubHeight & ";"
         arr(5) = " var SMspeed" & numSuffix & " = " & Speed_TimeInterval & ";"
