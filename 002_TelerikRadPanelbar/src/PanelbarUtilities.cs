@@ -22,7 +22,7 @@ namespace Telerik.RadPanelbar
    {
     // Builds "key:value;" pairs. For example, width 10px and color red give
     // "width:10px;color:red;".
-    style += key.ToString() + ":" + Style[key] + ";";
+    style += key + ":" + Style[key] + ";";
    }
    return style;
   }

@@ -443,9 +443,9 @@ namespace Telerik.RadPanelbar
   {
    // Picks the IE or non-IE script resource by browser name. The script tag's language attribute
    // follows the same choice.
-   string tmpStrScrLang = (Page.Request.Browser.Browser=="IE")?"PanelbarScriptIE":"PanelbarScriptNS";
+   string tmpStrScrResource = (Page.Request.Browser.Browser=="IE")?"PanelbarScriptIE":"PanelbarScriptNS";
    System.Resources.ResourceManager rm = new System.Resources.ResourceManager("Telerik.RadPanelbar.RadPanelbarData",Assembly.GetExecutingAssembly());
-   MemoryStream ms = new MemoryStream((byte[]) rm.GetObject(tmpStrScrLang));
+   MemoryStream ms = new MemoryStream((byte[]) rm.GetObject(tmpStrScrResource));
    StreamReader sr = new StreamReader(ms);
    Page.RegisterClientScriptBlock("RadPanelbarScript", "<script language=\""+((Page.Request.Browser.Browser=="IE")?"JScript.Encode":"JavaScript")+"\">"+sr.ReadToEnd()+"</script>");
    rm.ReleaseAllResources();
